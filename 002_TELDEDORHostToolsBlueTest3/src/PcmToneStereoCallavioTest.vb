@@ -1,0 +1,24 @@
+Imports System.ComponentModel
+Imports TELDEDOR.HostTools.Common.TestControl
+Imports TELDEDOR.HostTools.Common.Util
+
+Public Class PcmToneStereoCallavioTest : Inherits PcmToneCallavioBase
+
+    Private Enum Channels As UShort
+        <DescriptionAttribute("Both (L & R)")> LEFT_AND_RIGHT = 0
+        <DescriptionAttribute("Left only")> LEFT = 1
+        <DescriptionAttribute("Right only")> RIGHT = 2
+    End Enum
+
+    Public Sub New()
+        MyBase.New("PCM TONE STEREO")
+        MyBase.Parameters.Add(New TestParameter("Channel(s)", CInt(Channels.LEFT_AND_RIGHT), TestParameter.eDataType.Enumeration, GetType(Channels)))
+    End Sub
+
+    Public Overrides Function PerformTest() As Integer
+        ' The DC offset position gets a fixed value. Parameters(2) here holds the channel
+        ' selection.
+        Return Global.TestEngine.radiotestPcmToneStereo(TestEngine.TestEngineHandle, CUShort(MyBase.Parameters(0).Value), CUShort(MyBase.Parameters(1).Value), &HDEAD, CUShort(MyBase.Parameters(2).Value))
+    End Function
+
+End Class
