@@ -162,13 +162,8 @@ namespace TELDEDOR.HostTools.NvsApp
                 mDeviceChipSelect = (Int16)numericChipSelect.Value;
                 mNoCheckBeforeBurn = checkBoxNoCheckBeforeBurn.Checked;
                 mNoVerifyAfterBurn = checkBoxNoVerify.Checked;
-            }
-            else
-            {
-                // buttonOK has DialogResult.OK, so clicking it would close the dialog even when
-                // validation fails. Resetting the result to None keeps the dialog open so the user
-                // can correct the pins.
-                DialogResult = DialogResult.None;
+                // Set here, not on buttonOK: Mono closes a modal form as soon as DialogResult is set.
+                DialogResult = DialogResult.OK;
             }
         }
 
@@ -439,7 +434,6 @@ namespace TELDEDOR.HostTools.NvsApp
             // buttonOK
             //
             this.buttonOK.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
-            this.buttonOK.DialogResult = DialogResult.OK;
             this.buttonOK.Location = new Point(248, 407);
             this.buttonOK.Name = "buttonOK";
             this.buttonOK.Size = new Size(75, 23);
