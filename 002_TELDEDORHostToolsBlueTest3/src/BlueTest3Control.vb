@@ -101,13 +101,14 @@ Partial Public Class BlueTest3Control
         Me.StopCurrentTest()
 
         'reset tests
-        If aEventType = LeTesterInterface.TifEvent.ConfigFailure OrElse aEventType = LeTesterInterface.TifEvent.ClosedByTester Then
+        If aEventType = LeTesterInterface.TifEvent.RESET OrElse aEventType = LeTesterInterface.TifEvent.RECONNECT Then
             Me.ResetTests()
         End If
 
         'disconnect device
-        If aEventType = LeTesterInterface.TifEvent.ClosedByTester Then
-            ' When the tester closes the link, the interface closes and the device reconnects.
+        If aEventType = LeTesterInterface.TifEvent.RECONNECT Then
+            ' When the user chose to reconnect after a comms error, the interface closes and the
+            ' device reconnects.
             ' Any other event leaves it open and locks out local tests and resets, which
             ' CloseTesterIf later re-enables.
             Me.CloseTesterIf()
@@ -157,7 +158,7 @@ Partial Public Class BlueTest3Control
         Dim lLeDut As LeDutTe = New LeDutTe(New LeDutTe.ReportDelegate(AddressOf Me.TesterIfReport), Me.TestEngine)
         ' The dialog's protocol setting picks the two-wire or the HCI implementation; both
         ' report through the same delegates and drive the chip through the same LeDutTe.
-        If Me.mTesterIfDialog.TesterIfProtocol = LeTesterInterface.UartProtocol.TwoWire Then
+        If Me.mTesterIfDialog.TesterIfProtocol = LeTesterInterface.UartProtocol.TWO_WIRE Then
             Me.mTesterIf = New LeTesterInterfaceTwoWire(New LeTesterInterface.ReportDelegate(AddressOf Me.TesterIfReport), New LeTesterInterface.TifEventDelegate(AddressOf Me.TifEventHandler), lLeDut)
         Else
             Me.mTesterIf = New LeTesterInterfaceHci(New LeTesterInterface.ReportDelegate(AddressOf Me.TesterIfReport), New LeTesterInterface.TifEventDelegate(AddressOf Me.TifEventHandler), lLeDut)

@@ -8,6 +8,7 @@ Imports TELDEDOR.HostTools.Common.XapHelperClr
 ''' set before Connect. ChipFamily stays 0 until a connection succeeds.
 ''' </summary>
 Public Class Device
+    Inherits TestEngine
 
     Implements IDeviceControl
 

@@ -218,6 +218,20 @@ Public Class RadTxEnhancedTest
   '=========================================================================
   Public Sub New()
     MyBase.New("TX ENHANCED")
+    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Packet Type", EnhPacketType.DH1, TestParameter.eDataType.typeUInt8, GetType(EnhPacketType)))
+    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.typeUInt16))
+    Parameters.Add(New TestParameter("Payload", EnhPayloadBitPattern.PSEUDO_RANDOM_BS9, TestParameter.eDataType.typeUInt8, GetType(EnhPayloadBitPattern)))
+    Parameters.Add(New TestParameter("Access code (hex)", 0L, TestParameter.eDataType.Hexadecimal))
+    Parameters.Add(New TestParameter("TX type", SignalType.BURSTING, TestParameter.eDataType.typeUInt8, GetType(SignalType)))
+    Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", MAX_LTADDR), CLng(DEFAULT_LTADDR), TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("Hop offset (0-{0})", MAX_HOP_OFFSET), 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("Edge channels to remove (0-{0})", MAX_EDGE_CHANNELS), 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Channel usage", ChannelUsage.ALL, TestParameter.eDataType.typeUInt8, GetType(ChannelUsage)))
+    Parameters.Add(New TestParameter("Hold mode", 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Hold coarse clock", 0L, TestParameter.eDataType.Decimal))
+    Parameters.Add(New TestParameter("LE power", CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("BR/EDR power (0-{0})", MAX_POWER_LEVEL), CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.typeUInt8))
   End Sub
 
 End Class
@@ -470,6 +484,21 @@ Public Class RadRxEnhancedTest
   '=========================================================================
   Public Sub New()
     MyBase.New("RX ENHANCED")
+    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Packet Type", EnhPacketType.DH1, TestParameter.eDataType.typeUInt8, GetType(EnhPacketType)))
+    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.typeUInt16))
+    Parameters.Add(New TestParameter("Payload", EnhPayloadBitPattern.PSEUDO_RANDOM_BS9, TestParameter.eDataType.typeUInt8, GetType(EnhPayloadBitPattern)))
+    Parameters.Add(New TestParameter("Access code (hex)", 0L, TestParameter.eDataType.Hexadecimal))
+    Parameters.Add(New TestParameter("RX type", SignalType.BURSTING, TestParameter.eDataType.typeUInt8, GetType(SignalType)))
+    Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", MAX_LTADDR), CLng(DEFAULT_LTADDR), TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("Hop offset (0-{0})", MAX_HOP_OFFSET), 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("Edge channels to remove (0-{0})", MAX_EDGE_CHANNELS), 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Channel usage", ChannelUsage.ALL, TestParameter.eDataType.typeUInt8, GetType(ChannelUsage)))
+    Parameters.Add(New TestParameter("Hold mode", 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Packet limit (0: none)", 0L, TestParameter.eDataType.Decimal))
+    Parameters.Add(New TestParameter("Sync threshold", 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter(String.Format("RX SW gain (0-{0})", MAX_RX_SW_GAIN), 0L, TestParameter.eDataType.typeUInt8))
+    Parameters.Add(New TestParameter("Report interval (s)", 1L, TestParameter.eDataType.typeUInt8))
   End Sub
 End Class
 

@@ -16,7 +16,6 @@ Namespace TestControl
 
         Private ReadOnly mName As String
         Private ReadOnly mParameters As New List(Of TestParameter)
-        Private mReport As String = ""
 
         Protected Sub New(ByVal aName As String)
             mName = aName
@@ -49,14 +48,10 @@ Namespace TestControl
             Return lResult
         End Function
 
+        ''' <summary>The text RunTest hands back; "" by default (no report).</summary>
         Protected Overridable Function GetReport() As String
-            Return mReport
+            Return ""
         End Function
-
-        ''' <summary>Sets the text GetReport returns; "" is the default (no report).</summary>
-        Protected Sub SetReport(ByVal aReport As String)
-            mReport = aReport
-        End Sub
 
         Public Overridable Function GetExecuteValidity() As Boolean
             Return True
@@ -72,9 +67,8 @@ Namespace TestControl
             Return 0
         End Function
 
-        ''' <summary>Called after the chip was reset; the report returns to its default.</summary>
+        ''' <summary>Called after the chip was reset.</summary>
         Public Overridable Sub Reset()
-            mReport = ""
         End Sub
 
     End Class

@@ -1,0 +1,15 @@
+Imports TELDEDOR.HostTools.Common.TestControl
+
+Public Class PcmExtLbCallavioTest : Inherits Test
+
+    Public Sub New()
+        MyBase.New("PCM EXT LB")
+        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+    End Sub
+
+    Public Overrides Function PerformTest() As Integer
+        ' There is no PCM mode parameter here, so the mode position gets a fixed value.
+        Return Global.TestEngine.radiotestPcmExtLbIf(TestEngine.TestEngineHandle, &HDEAD, CUShort(MyBase.Parameters(0).Value))
+    End Function
+
+End Class
