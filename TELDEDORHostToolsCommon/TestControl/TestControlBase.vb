@@ -384,6 +384,7 @@ Namespace TestControl
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If disposing Then mTimer.Dispose()
+            If disposing AndAlso mDevice IsNot Nothing AndAlso mDevice.Connected Then mDevice.Disconnect()
             MyBase.Dispose(disposing)
         End Sub
 

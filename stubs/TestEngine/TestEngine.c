@@ -5,7 +5,7 @@
    code reads back after writing: NVM tags, PS keys (the xtal offset among them), PIO lines and
    a provoked fault, which the next fault poll reports once. An open naming no port fails.
    Environment: TE_FAMILY (default 4), TE_CHIP_ID (default 0x00300000), TE_CHIP_NAME, TE_HQ
-   (1 = HQ supported, default 1), TE_FAIL (names of functions that return 0, comma-separated,
+   (1 = HQ supported, default 1), TE_FAIL (names of functions that return 0 (radiotestPcmTimingInIf: 2), comma-separated,
    or * for every call after open). */
 #include <stdarg.h>
 #include <stdint.h>
@@ -284,7 +284,11 @@ FN(teAudioCloseSink, (u32 h, u16 aId), "%u, %u", h, aId)
 FN(radiotestPcmTone, (u32 h, u16 aFreq, u16 aAmpl, u16 aDc), "%u, %u, %u, %u", h, aFreq, aAmpl, aDc)
 FN(radiotestPcmToneIf, (u32 h, u16 aFreq, u16 aAmpl, u16 aDc, u16 aIf), "%u, %u, %u, 0x%X, %u", h, aFreq, aAmpl, aDc, aIf)
 FN(radiotestPcmToneStereo, (u32 h, u16 aFreq, u16 aAmpl, u16 aDc, u16 aChannels), "%u, %u, %u, 0x%X, %u", h, aFreq, aAmpl, aDc, aChannels)
-FN(radiotestPcmTimingInIf, (u32 h, u16 aClockPio, u16 aSyncPio, u16 aIf), "%u, 0x%X, 0x%X, 0x%X", h, aClockPio, aSyncPio, aIf)
+/* A failing call answers 2, "not supported", as a chip without PCM interfaces does. */
+int radiotestPcmTimingInIf(u32 h, u16 aClockPio, u16 aSyncPio, u16 aIf)
+{
+    return call(__func__, "%u, 0x%X, 0x%X, 0x%X", h, aClockPio, aSyncPio, aIf) ? 2 : 1;
+}
 FN(radiotestPcmTimingIn, (u32 h, u16 aClockPio, u16 aSyncPio), "%u, %u, %u", h, aClockPio, aSyncPio)
 FN(radiotestPcmLb, (u32 h, u16 aMode), "%u, %u", h, aMode)
 FN(radiotestPcmExtLb, (u32 h, u16 aMode), "%u, %u", h, aMode)
