@@ -133,8 +133,9 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
             while ((mBackgroundWorker.CancellationPending == false) && !CommsError())
             {
                 // The event is auto-reset, so several DataReceived calls before this wait collapse
-                // into one wake; TesterReadBytes then drains everything available.
-                if (mDataReceivedAutoResetEvent.WaitOne(100))
+                // into one wake; TesterReadBytes then drains everything available. A timeout with
+                // bytes waiting reads too, as Mono never raises DataReceived.
+                if (mDataReceivedAutoResetEvent.WaitOne(100) || (mSerialPort.IsOpen && mSerialPort.BytesToRead > 0))
                 {
                     TesterReadBytes();
                     ProcessCommand();
