@@ -47,6 +47,7 @@ Public Class BlueTest3ControlTests
 
     ''' <summary>Disposing the control closes the device and its fault checker.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        CloseTester()
         Environment.SetEnvironmentVariable("TE_FAIL", Nothing)
         mForm.Dispose()
     End Sub
