@@ -137,7 +137,7 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
                             // Other features not currently supported.
                             statusReport |= (ushort)((features & 0x0020) >> 4);
                             statusReport |= (ushort)((features & 0x0100) >> 6);
-                            statusReport |= (ushort)((features & 0x0200) >> 7);
+                            statusReport |= (ushort)((features & 0x0200) >> 6);
                             break;
                         case LETS_CTRL_PDU_LEN:
                         case LETS_CTRL_NO_CTE:

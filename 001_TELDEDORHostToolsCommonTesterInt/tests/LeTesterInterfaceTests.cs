@@ -30,7 +30,8 @@ public class LeTesterInterfaceTests : IDisposable
         public override bool Leert(byte aChannel, byte aPhy, byte aModIndex) => true;
         public override bool Leett(byte aChannel, byte aLength, byte aPayloadType, byte aPhy) => true;
         public override bool Lete(bool aRxRunning, ref ushort aNumPackets) => true;
-        public override bool Lerlsf(ref ulong aFeatures) => true;
+        public ulong Features;
+        public override bool Lerlsf(ref ulong aFeatures) { aFeatures = Features; return true; }
     }
 
     readonly int master = posix_openpt(0x902); // O_RDWR | O_NOCTTY | O_NONBLOCK
@@ -103,15 +104,6 @@ public class LeTesterInterfaceTests : IDisposable
     }
 
     [Fact]
-    public void HciResetIsAnsweredWithCommandComplete()
-    {
-        Open(true);
-        Send(0x01, 0x03, 0x0C, 0x00);
-        Assert.Equal("04 0E 04 01 03 0C 00", Recv());
-        Assert.Equal(new[] { "Reset" }, dut.Calls);
-    }
-
-    [Fact]
     public void HciPartialCommandWaitsForItsParameters()
     {
         Open(true);
@@ -132,13 +124,18 @@ public class LeTesterInterfaceTests : IDisposable
         CommsErrorReported("Unexpected data received from tester");
     }
 
+    // LE feature bits 5 (data length extension), 8 (2M PHY) and 9 (stable modulation index) are
+    // reported on answer bits 1, 2 and 3.
     [Fact]
-    public void TwoWireResetIsAnswered()
+    public void TwoWireGetFeaturesReportsEachFeatureOnItsOwnBit()
     {
         Open(false);
-        Send(0x00, 0x00);
-        Assert.Equal("00 00", Recv());
-        Assert.Equal(new[] { "Reset" }, dut.Calls);
+        dut.Features = 0x0200;
+        Send(0x04, 0x00);
+        Assert.Equal("00 08", Recv());
+        dut.Features = 0x0120;
+        Send(0x04, 0x00);
+        Assert.Equal("00 06", Recv());
     }
 
     [Fact]

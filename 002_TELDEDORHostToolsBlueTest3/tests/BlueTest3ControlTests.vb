@@ -117,9 +117,32 @@ Public Class BlueTest3ControlTests
         Assert.Equal(aChipId <> FAMILY1, lLog.Contains("Apps1 firmware version 1003."))
     End Sub
 
-    <Fact>
-    Public Sub ConnectWithoutPortFailsAndListsNothing()
-        Assert.False(Connect(QHCI, aPort:=""))
+    Private Declare Function dup Lib "libc" (ByVal aFd As Integer) As Integer
+    Private Declare Function dup2 Lib "libc" (ByVal aFd As Integer, ByVal aFd2 As Integer) As Integer
+    Private Declare Function creat Lib "libc" (ByVal aPath As String, ByVal aMode As Integer) As Integer
+
+    ''' <summary>Runs aAction and returns the calls the stand-in logged to standard error meanwhile.</summary>
+    Private Shared Function StandInLog(ByVal aAction As Action) As String
+        Dim lPath As String = IO.Path.GetTempFileName()
+        Dim lFile As Integer = creat(lPath, &H1A4)
+        Dim lSaved As Integer = dup(2)
+        dup2(lFile, 2)
+        Try
+            aAction()
+        Finally
+            dup2(lSaved, 2)
+            close(lSaved)
+            close(lFile)
+        End Try
+        Return IO.File.ReadAllText(lPath)
+    End Function
+
+    ' An open that fails, or a chip that answers no family, fails the connection and closes the engine.
+    <Theory>
+    <InlineData("", Nothing)>
+    <InlineData("/dev/ttyS0", "teGetChipFamily")>
+    Public Sub FailedConnectClosesTheEngineAndListsNothing(ByVal aPort As String, ByVal aFail As String)
+        Assert.Contains("closeTestEngine", StandInLog(Sub() Assert.False(Connect(QHCI, aFail, aPort))))
         Assert.Contains("Connection failed: cannot open", Text("TextControl"))
         Assert.Equal(0, Find(Of ListBox)("ListTests").Items.Count)
         Assert.False(Find(Of Button)("ButtonRun").Enabled)

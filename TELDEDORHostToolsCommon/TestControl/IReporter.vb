@@ -12,7 +12,7 @@ Namespace TestControl
             Main = 0
             RESULT = 0
             RESULTS = 0
-            ''' <summary>Snapshot, cleared before each poll of a continuous test.</summary>
+            ''' <summary>Snapshot; the test clears it itself when it needs to.</summary>
             Lower = 1
             Rep1 = 1
             TEST_SPECIFIC = 1

@@ -117,7 +117,6 @@ Namespace TestControl
                 mContinuousTest = Nothing
                 Return
             End If
-            Clear(IReporter.ReportWindows.Lower)
             Dim lContinue As Boolean = PerformContinuousTest(lTest)
             If mContinuousTest Is lTest Then
                 ContinuousTest = If(lContinue, lTest, Nothing)
@@ -138,6 +137,7 @@ Namespace TestControl
             If mTransport Is Nothing OrElse mDevice Is Nothing Then
                 lError = "no transport set"
             ElseIf Not mDevice.Connect() Then
+                mDevice.Disconnect()
                 lError = "cannot open " & mTransport.Port
             ElseIf Not ConfigureDevice() Then
                 mDevice.Disconnect()

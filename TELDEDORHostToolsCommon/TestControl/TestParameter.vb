@@ -36,7 +36,7 @@ Namespace TestControl
         End Enum
 
         ' Per type: minimum, maximum, hex digits shown (-1: decimal, 0: hex unpadded).
-        Private Shared ReadOnly sRanges As New Dictionary(Of eDataType, Long()) From {
+        Private Shared ReadOnly mRanges As New Dictionary(Of eDataType, Long()) From {
             {eDataType.Decimal8, {0, Byte.MaxValue, -1}}, {eDataType.HEX, {0, UShort.MaxValue, 4}},
             {eDataType.DT_Short, {Short.MinValue, Short.MaxValue, -1}}, {eDataType.Decimal, {0, UInteger.MaxValue, -1}},
             {eDataType.Decimal16, {0, UShort.MaxValue, -1}}, {eDataType.DT_Int, {Integer.MinValue, Integer.MaxValue, -1}},
@@ -141,7 +141,7 @@ Namespace TestControl
             Dim lIndex As Integer = If(mChoices Is Nothing, -1, Array.IndexOf(mChoices, aValue))
             If lIndex >= 0 Then Return mChoiceNames(lIndex)
             Dim lRange As Long() = Nothing
-            If Not sRanges.TryGetValue(mType, lRange) OrElse lRange(2) < 0 Then Return aValue.ToString()
+            If Not mRanges.TryGetValue(mType, lRange) OrElse lRange(2) < 0 Then Return aValue.ToString()
             Return If(aValue < 0, "-", "") & Math.Abs(aValue).ToString("X" & lRange(2))
         End Function
 
@@ -188,7 +188,7 @@ Namespace TestControl
                 End If
                 lExpected = "one of " & String.Join(", ", mChoiceNames)
             Else
-                Dim lRange As Long() = sRanges(mType)
+                Dim lRange As Long() = mRanges(mType)
                 Dim lValue As Long
                 Dim lOk As Boolean
                 If lRange(2) < 0 Then

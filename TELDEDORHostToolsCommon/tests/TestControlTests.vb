@@ -133,7 +133,8 @@ Public Class ContinuousTestTests
             Dim lExpected As Integer = If(aStop, lHost.Test.Polls, Math.Max(aFailAt, aDisableAt))
             Pump(lHost, lExpected)
             Assert.Equal(lExpected, lHost.Test.Polls)
-            Assert.Equal("poll " & lExpected, lHost.Controls.Find("TextSnapshot", True)(0).Text.Trim())
+            ' The snapshot is the test's own: the framework clears nothing between polls.
+            Assert.Equal(Enumerable.Range(1, lExpected).Select(Function(i) "poll " & i), lHost.Controls.Find("TextSnapshot", True)(0).Text.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
         End Using
     End Sub
 
