@@ -148,14 +148,15 @@ Public Class BlueTest3ControlTests
         Assert.False(Find(Of Button)("ButtonRun").Enabled)
     End Sub
 
-    ' The BER test polls into the window the options choose, and stops on Stop.
+    ' The BER test polls into the window the options choose (BER view: the header once, then a row per poll), and stops on Stop.
     <Fact>
     Public Sub LegacyRadioRunsAndPollsUntilStopped()
         Assert.True(Connect(FAMILY4))
         Assert.Contains("Radio Test TXSTART successful", Run("TXSTART", "2402", "10,20", "-5"))
         Assert.Contains("Radio Test BIT ERR1 successful", Run("BIT ERR1", "2402"))
         Find(Of RadioButton)("Option2").Checked = True
-        Assert.True(WaitFor(Function() Text("TextSnapshot").Contains("0.25  10000")))
+        Assert.True(WaitFor(Function() Count("TextSnapshot", "0.25  10000") >= 2))
+        Assert.Equal(1, Count("TextSnapshot", "%BER"))
         Find(Of RadioButton)("Option1").Checked = True
         Assert.True(WaitFor(Function() Text("TextResults").Contains("Bits in error:            25")))
         Find(Of Button)("ButtonStop").PerformClick()
