@@ -130,7 +130,7 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
         /// </summary>
         private void DoWorkHandler(object sender, EventArgs e)
         {
-            while ((mBackgroundWorker.CancellationPending == false) && !CommsError())
+            while ((((BackgroundWorker)sender).CancellationPending == false) && !CommsError())
             {
                 // The event is auto-reset, so several DataReceived calls before this wait collapse
                 // into one wake; TesterReadBytes then drains everything available. A timeout with
@@ -168,11 +168,12 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
         }
 
         /// <summary>
-        /// Port settings are applied before Close, which only acts if the port is open, so a
-        /// reconnect stops the old worker before a fresh worker and events are created.
+        /// Close comes first, as an open port takes no new name; it only acts if the port is open,
+        /// so a reconnect stops the old worker before a fresh worker and events are created.
         /// </summary>
         public void Open(string aPort, uint aBaudRate)
         {
+            Close();
             mSerialPort.PortName = aPort;
             mSerialPort.BaudRate = checked((int)aBaudRate);
             mSerialPort.Handshake = Handshake.None;
@@ -180,22 +181,21 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
             mSerialPort.StopBits = StopBits.One;
             mSerialPort.DataBits = 8;
 
-            Close();
             mBackgroundWorker = new BackgroundWorker();
             mBackgroundWorker.WorkerSupportsCancellation = true;
+            mCommsError = false;
             mDataReceivedAutoResetEvent.Reset();
             mWorkerCompleteAutoResetEvent.Reset();
 
             try
             {
-                // The worker starts before the port opens; until data arrives it just polls the
-                // cancel flag every 100 ms.
-                mBackgroundWorker.RunWorkerAsync();
                 mSerialPort.Open();
                 // Discards whatever was already waiting on the port so a stale partial command is
                 // not parsed as the first command.
                 TesterReadBytes();
                 mCommandBuffer.Clear();
+                // The worker starts only now, so from here on it alone touches the command buffer.
+                mBackgroundWorker.RunWorkerAsync();
 
                 string uart_protocol;
                 if (this.GetType() == typeof(LeTesterInterfaceTwoWire))
@@ -361,8 +361,8 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
 
         /// <summary>
         /// Sets the error flag before showing the modal prompt, so the worker loop and DataReceived
-        /// stop handling data while the dialog is open. Choosing Yes raises RECONNECT; the flag is
-        /// not cleared here.
+        /// stop handling data while the dialog is open. Choosing Yes raises RECONNECT; only Open
+        /// clears the flag.
         /// </summary>
         private void SetCommsError(string aErrorType)
         {

@@ -159,7 +159,7 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
 
             byte status = HCI_CMD_SUCCESS;
 
-            if (ogf == HCI_CONTROL_OGF)
+            if (ogf == HCI_CONTROL_OGF && (ocf == HCI_OCF_RESET || ocf == HCI_OCF_WRITE_SCAN_ENABLE))
             {
                 if (ocf == HCI_OCF_RESET)
                 {

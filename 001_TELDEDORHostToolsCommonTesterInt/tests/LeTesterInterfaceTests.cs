@@ -124,6 +124,21 @@ public class LeTesterInterfaceTests : IDisposable
         CommsErrorReported("Unexpected data received from tester");
     }
 
+    // A controller command other than reset and write scan enable is answered as unknown and is a
+    // comms error; opening the same interface again clears the error, and commands are answered.
+    [Fact]
+    public void HciUnknownControllerCommandIsAnsweredAndReopenAnswersAgain()
+    {
+        Open(true);
+        Send(0x01, 0x01, 0x0C, 0x08, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0x3F, 0x20);
+        Assert.Equal("04 0E 04 01 01 0C 01", Recv());
+        CommsErrorReported("Unknown command received from tester");
+        tif.Open(Marshal.PtrToStringAnsi(ptsname(master)), 115200);
+        Send(0x01, 0x03, 0x0C, 0x00);
+        Assert.Equal("04 0E 04 01 03 0C 00", Recv());
+        Assert.Equal(new[] { "Reset" }, dut.Calls);
+    }
+
     // LE feature bits 5 (data length extension), 8 (2M PHY) and 9 (stable modulation index) are
     // reported on answer bits 1, 2 and 3.
     [Fact]
