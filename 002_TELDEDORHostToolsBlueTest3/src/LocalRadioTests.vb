@@ -599,8 +599,12 @@ Public Class RadLeTxBurstTest
     lPower = Parameters.Item(4).Value
 
     If lResult = 1 Then
-      ' Power indices run from 0 to 11, matching the range shown in the parameter label.
-      If lPower > 11 Then
+      ' LE has 40 channels (0-39); power indices run from 0 to 11. Both limits match the ranges
+      ' shown in the parameter labels.
+      If lChannel > 39 Then
+        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0}", 39))
+        lResult = 0
+      ElseIf lPower > 11 Then
         mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Power must be <= {0}", 11))
         lResult = 0
       ElseIf lPacketType >= PacketType.QHS_P2 AndAlso lPayloadLength > 1023 Then
@@ -636,8 +640,7 @@ Public Class RadLeTxBurstTest
   '=========================================================================
   Public Sub New()
     MyBase.New("LE TX BURST")
-    Parameters.Add(New TestParameter("Hop Offset", 1, TestParameter.eDataType.Number, _
-                                     {1, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16}))
+    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", 39), 1, TestParameter.eDataType.Number))
     Parameters.Add(New TestParameter("Packet length (bytes)", 255, TestParameter.eDataType.Word))
     Parameters.Add(New TestParameter("Payload", 0, TestParameter.eDataType.Number, GetType(PayloadBitPattern)))
     Parameters.Add(New TestParameter("Packet Type", 1, TestParameter.eDataType.Number, GetType(PacketType)))

@@ -248,8 +248,8 @@ Public Class SetXtalOffsetTest
         ElseIf lOffset <> 0 Then
             ' MsgBox is modal, so the run waits here until the operator closes it.
             MsgBox("The current offset is non-zero. Reset it to zero with PSTool / PSCli before trying again.", MsgBoxStyle.Exclamation, "Current offset non-zero")
-            ' The read succeeded, so lResult is still 1 and the method returns 1 on this
-            ' abort. No final success or failure line is logged.
+            ' The abort is returned as a failure. No final success or failure line is logged.
+            lResult = 0
             lEnableTest = False
             mReporter.Report(IReporter.ReportWindows.LOG, "Operation aborted")
         Else

@@ -249,6 +249,7 @@ Public Class BlueTest3ControlTests
     <InlineData(QHCI, "CW TX", 0, "79", "ERROR: Channel must be <= 78")>
     <InlineData(QHCI, "PACKET TX", 10, "400", "ERROR: Payload bytes must be <= 339 for packet type DH5")>
     <InlineData(QHCI, "LE TX BURST", 1, "300", "ERROR: Payload length for LE packets must be <= 255")>
+    <InlineData(QHCI, "LE TX BURST", 0, "40", "ERROR: Channel must be <= 39")>
     <InlineData(QHCI, "START AUDIO TONE", 1, "3", "ERROR: Channel(s) must be <= 2 for CODEC.")>
     <InlineData(FAMILY4, "CFG PKT", 1, "28", "ERROR: Packet Size for DH1 must be <= 27")>
     <InlineData(QHCI, "Set Freq. Trims", 0, "32", "ERROR: Load Capacitance must be between 0 and 31")>
