@@ -1,6 +1,6 @@
 /* Stand-in for the vendor library TestEngine.dll and the chip behind it, built into
    libTestEngine.so, which Mono loads for "TestEngine.dll". Plain: each function declared in
-   002_TELDEDORHostToolsBlueTest3/src/TestEngine.vb writes one line, its name and arguments, to
+   TELDEDOR.HostTools.BlueTest3/src/TestEngine.vb writes one line, its name and arguments, to
    standard error and returns 1, filling its outputs with simple values. It keeps only what the
    code reads back after writing: NVM tags, PS keys (the xtal offset among them), PIO lines and
    a provoked fault, which the next fault poll reports once. An open naming no port fails.
