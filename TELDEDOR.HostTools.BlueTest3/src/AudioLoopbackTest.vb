@@ -47,19 +47,19 @@ Public MustInherit Class AudioLoopbackTest : Inherits AudioTest
             If Ret = 1 AndAlso lp.TransformId > 0 Then
                 Ret = Global.TestEngine.teAudioDisconnect(TestEngine.TestEngineHandle, lp.TransformId)
                 If Ret <> 1 Then
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to disconnect audio between source channel {0} and sink channel {1}.", lp.SourceChannelId, lp.SinkChannelId))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to disconnect audio between source channel {0} and sink channel {1}.", lp.SourceChannelId, lp.SinkChannelId))
                 End If
             End If
             If Ret = 1 AndAlso lp.SourceId > 0 Then
                 Ret = Global.TestEngine.teAudioCloseSource(TestEngine.TestEngineHandle, lp.SourceId)
                 If Ret <> 1 Then
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to close audio source for channel {0}.", lp.SourceChannelId))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to close audio source for channel {0}.", lp.SourceChannelId))
                 End If
             End If
             If Ret = 1 AndAlso lp.SinkId > 0 Then
                 Ret = Global.TestEngine.teAudioCloseSink(TestEngine.TestEngineHandle, lp.SinkId)
                 If Ret <> 1 Then
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to close audio sink for channel {0}.", lp.SinkChannelId))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to close audio sink for channel {0}.", lp.SinkChannelId))
                 End If
             End If
             If Ret <> 1 Then Exit For

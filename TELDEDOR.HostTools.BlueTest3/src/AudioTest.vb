@@ -25,17 +25,17 @@ Public MustInherit Class AudioTest : Inherits Test
         If aDevice = StreamDevice.CODEC OrElse aDevice = StreamDevice.DIGITAL_MIC Then
             If aChannel > MAX_CHANNEL_VALUE Then
                 Ret = 0
-                mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Channel(s) must be <= {0} for {1}.", CUShort(MAX_CHANNEL_VALUE), aDevice.ToString))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel(s) must be <= {0} for {1}.", CUShort(MAX_CHANNEL_VALUE), aDevice.ToString))
             End If
         ElseIf aDevice = StreamDevice.PCM Then
             If aChannel > 3 Then
                 Ret = 0
-                mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Channel(s) (timeslot) must be <= {0} for {1}.", 3, aDevice.ToString))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel(s) (timeslot) must be <= {0} for {1}.", 3, aDevice.ToString))
             End If
         Else
             If aChannel > 1 Then
                 Ret = 0
-                mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Channel(s) (timeslot) must be <= {0} for {1}.", 1, aDevice.ToString))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel(s) (timeslot) must be <= {0} for {1}.", 1, aDevice.ToString))
             End If
         End If
 

@@ -48,7 +48,7 @@ Public MustInherit Class BleRadioTestEnhanced
             ' caller still starts the test.
             Select Case aChannel
                 Case 0, 12, 39
-                    mReporter.Report(IReporter.ReportWindows.ERROR_WND, _
+                    mReporter.Report(IReporter.ReportWindows.LOG, _
                         "WARNING: The 2M PHY option is not supported for channels 0, 12 and 39 in end user scenarios, as per the BT specification. Therefore, product certification testing should not be performed with the 2M PHY on these channels.")
             End Select
 

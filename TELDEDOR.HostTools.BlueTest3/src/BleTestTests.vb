@@ -101,7 +101,7 @@ Public MustInherit Class BleRadioTestBasic
                 Dim lRcvdPktCount As UInt16
                 lId = hqGetBleRxPktCount(TestEngine.TestEngineHandle, PKT_REPORT_TIMEOUT_MS, lRcvdPktCount)
                 If lId = Test.c_host_Clean_Exit Then
-                    mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("Received packet count: {0}", lRcvdPktCount))
+                    mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("Received packet count: {0}", lRcvdPktCount))
                 End If
             End If
             ' The state is cleared only when END succeeded, so a failed END is retried by the next

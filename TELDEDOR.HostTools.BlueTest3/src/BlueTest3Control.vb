@@ -128,7 +128,7 @@ Partial Public Class BlueTest3Control
     End Sub
 
     Private Sub TesterIfReport(ByVal aMessage As String)
-        Report(IReporter.ReportWindows.Control, aMessage)
+        Report(IReporter.ReportWindows.LOG, aMessage)
     End Sub
 
     Public Sub ConfigureTesterIf()
@@ -167,7 +167,7 @@ Partial Public Class BlueTest3Control
 
         ' ModeChange is raised only when the port actually connected.
         If Me.mTesterIf.Connected Then
-            Report(IReporter.ReportWindows.Control, "*** LE TESTER INTERFACE ENABLED ***")
+            Report(IReporter.ReportWindows.LOG, "*** LE TESTER INTERFACE ENABLED ***")
             Me.OnModeChange()
         End If
 
@@ -185,7 +185,7 @@ Partial Public Class BlueTest3Control
             Me.EnableControl(ButtonUser1, True)
             Me.EnableControl(ButtonUser2, True)
 
-            Report(IReporter.ReportWindows.Control, "*** LE TESTER INTERFACE DISABLED ***")
+            Report(IReporter.ReportWindows.LOG, "*** LE TESTER INTERFACE DISABLED ***")
             Me.OnModeChange()
         End If
 
@@ -233,19 +233,19 @@ Partial Public Class BlueTest3Control
 
         If lRetVal = 1 Then
             Me.ResetTests()
-            Report(IReporter.ReportWindows.Main, String.Format("Chip {0} : success", lMessage))
+            Report(IReporter.ReportWindows.RESULTS, String.Format("Chip {0} : success", lMessage))
 
             ' Enable buttons again
             Me.EnableButtons(True)
         ElseIf lRetVal = 0 Then
             ' Restore buttons if test failed
-            Report(IReporter.ReportWindows.Main, String.Format("Chip {0} : failed", lMessage))
+            Report(IReporter.ReportWindows.RESULTS, String.Format("Chip {0} : failed", lMessage))
 
             Me.EnableButtons(True)
         Else
             ' On a lost handle, buttons are not re-enabled here; ReConnect is left to restore
             ' the control.
-            Report(IReporter.ReportWindows.Main, "Invalid truetest handle. Attempting reconnection")
+            Report(IReporter.ReportWindows.RESULTS, "Invalid truetest handle. Attempting reconnection")
             ' TT handle was lost
             MyBase.ReConnect()
         End If
@@ -268,17 +268,17 @@ Partial Public Class BlueTest3Control
 
         If lRetVal = 1 Then
             Me.ResetTests()
-            Report(IReporter.ReportWindows.Main, "Chip warm reset : success")
+            Report(IReporter.ReportWindows.RESULTS, "Chip warm reset : success")
 
             ' Enable buttons again
             Me.EnableButtons(True)
         ElseIf lRetVal = 0 Then
             ' Restore buttons if test failed
-            Report(IReporter.ReportWindows.Main, "Chip warm reset : failed")
+            Report(IReporter.ReportWindows.RESULTS, "Chip warm reset : failed")
 
             Me.EnableButtons(True)
         Else
-            Report(IReporter.ReportWindows.Main, "Invalid truetest handle. Attempting reconnection")
+            Report(IReporter.ReportWindows.RESULTS, "Invalid truetest handle. Attempting reconnection")
             ' TT handle was lost
             MyBase.ReConnect()
         End If
@@ -312,7 +312,7 @@ Partial Public Class BlueTest3Control
             ReportTestValidity = (Not lTest.RequiresHq) Or Me.TestEngine.ChipSupportsHq
 
             If Not ReportTestValidity Then
-                Report(IReporter.ReportWindows.Control, "Test disabled: Transport supporting HQ required")
+                Report(IReporter.ReportWindows.LOG, "Test disabled: Transport supporting HQ required")
             End If
         End If
     End Function
@@ -554,9 +554,9 @@ Partial Public Class BlueTest3Control
             ' result reports nothing.
             If Not String.IsNullOrEmpty(lResult) Then
                 If lRetVal = 1 Then
-                    Report(IReporter.ReportWindows.Control, String.Format(lResult, "successful"))
+                    Report(IReporter.ReportWindows.LOG, String.Format(lResult, "successful"))
                 Else
-                    Report(IReporter.ReportWindows.Control, String.Format(lResult, "failed"))
+                    Report(IReporter.ReportWindows.LOG, String.Format(lResult, "failed"))
                 End If
             End If
 
@@ -571,9 +571,9 @@ Partial Public Class BlueTest3Control
                 End If
             End If
         Catch lException As OverflowException
-            Report(IReporter.ReportWindows.Control, "Overflow during parameter conversion. Correct the parameter value(s).")
+            Report(IReporter.ReportWindows.LOG, "Overflow during parameter conversion. Correct the parameter value(s).")
         Catch lException As Exception
-            Report(IReporter.ReportWindows.Control, "Exception thrown by test: " & lException.Message)
+            Report(IReporter.ReportWindows.LOG, "Exception thrown by test: " & lException.Message)
         End Try
     End Sub
 

@@ -52,7 +52,7 @@ Public Class Device
 
         Res = TestEngine.teGetChipId(mHandle, ChipId)
         If Res <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Errors, "Failed call to teGetChipId")
+            mReporter.Report(IReporter.ReportWindows.LOG, "Failed call to teGetChipId")
         Else
 
             Dim FamId As UShort
@@ -74,10 +74,10 @@ Public Class Device
             Dim Dname As New Text.StringBuilder(128)
             Res = TestEngine.teGetChipDisplayName(TestEngineHandle, CUInt(Dname.Capacity), Dname)
             If Res <> 1 Then
-                mReporter.Report(IReporter.ReportWindows.Errors, "Failed call to teGetChipDisplayName")
+                mReporter.Report(IReporter.ReportWindows.LOG, "Failed call to teGetChipDisplayName")
             Else
                 mChipName = Dname.ToString
-                mReporter.Report(IReporter.ReportWindows.Information2, String.Format("Chip Family {0} (Family ID 0x{1:X4}).", mChipName, FamId))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Chip Family {0} (Family ID 0x{1:X4}).", mChipName, FamId))
 
                 Res = PrintDeviceFirmwareInfo()
             End If
@@ -97,7 +97,7 @@ Public Class Device
         Dim debugportid As Integer
 
         If Not mConnected Then
-            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("Opening {0}.", mTransport.Port))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Opening {0}.", mTransport.Port))
             If mTransport.Trans.Contains("SPITRANS=TRB") Then
                 mHandle = TestEngine.openTestEngine(128, GetDebugPortNumber(mTransport.Trans).ToString, 0, 5000, 0)
             ElseIf mTransport.Trans.Contains("SPITRANS=USBDBG") Then
@@ -254,7 +254,7 @@ Public Class Device
             ' Any result other than 0 or 1 ends fault logging for the rest of the connection.
             If Res <> 0 AndAlso Res <> 1 Then
                 finished = True
-                mReporter.Report(IReporter.ReportWindows.Information2, "WARNING: Fault checker failed. Fault logging disabled.")
+                mReporter.Report(IReporter.ReportWindows.LOG, "WARNING: Fault checker failed. Fault logging disabled.")
             End If
 
             ' Spend a little time off doing other things.
@@ -284,25 +284,25 @@ Public Class Device
                 For fault As UShort = 0 To aNumReports - 1
                     Dim desc As New System.Text.StringBuilder(128)
 
-                    mReporter.Report(IReporter.ReportWindows.Information2, "Fault Report:")
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("    Code: 0x{0:X}", aCodes(fault)))
+                    mReporter.Report(IReporter.ReportWindows.LOG, "Fault Report:")
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("    Code: 0x{0:X}", aCodes(fault)))
 
                     Res = TestEngine.teGetFaultDesc(TestEngineHandle, aCodes(fault), desc)
                     If Res = 1 Then
-                        mReporter.Report(IReporter.ReportWindows.Information2, String.Format("    Description: {0}", desc))
+                        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("    Description: {0}", desc))
                     Else
                         ' Reset to 1 so that a code with no description does not end fault logging
                         ' in FaultChecker.
                         Res = 1
-                        mReporter.Report(IReporter.ReportWindows.Information2, "    Description: UNRECOGNISED FAULT CODE")
+                        mReporter.Report(IReporter.ReportWindows.LOG, "    Description: UNRECOGNISED FAULT CODE")
                     End If
 
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("    Timestamp: {0}", aTimestamps(fault)))
-                    mReporter.Report(IReporter.ReportWindows.Information2, String.Format("    Occurences: {0}", aRepeats(fault)))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("    Timestamp: {0}", aTimestamps(fault)))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("    Occurences: {0}", aRepeats(fault)))
                 Next
             End If
             ' Receiving as many reports as were requested means the device may be holding more.
-            If aNumReports = aMaxReports Then mReporter.Report(IReporter.ReportWindows.Information2, "WARNING: Fault buffer full. There may be other logged faults")
+            If aNumReports = aMaxReports Then mReporter.Report(IReporter.ReportWindows.LOG, "WARNING: Fault buffer full. There may be other logged faults")
         End If
 
         Return Res
@@ -320,37 +320,37 @@ Public Class Device
 
         Res = TestEngine.teGetBuildId(mHandle, 0, BuildID)
         If Res <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Errors, "Failed call to teGetBuildId")
+            mReporter.Report(IReporter.ReportWindows.LOG, "Failed call to teGetBuildId")
         Else
-            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("BT firmware version {0}.", BuildID))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("BT firmware version {0}.", BuildID))
 
             Res = TestEngine.teGetChipFamily(mHandle, Family)
             If Res <> 1 Then
-                mReporter.Report(IReporter.ReportWindows.Errors, "Failed call to teGetChipFamily")
+                mReporter.Report(IReporter.ReportWindows.LOG, "Failed call to teGetChipFamily")
             Else
                 If Family = 4 Then
 
                     Res = TestEngine.teGetBuildId(mHandle, 1, BuildID)
                     If Res = 1 Then
-                        mReporter.Report(IReporter.ReportWindows.Information2, String.Format("Audio firmware version {0}.", BuildID))
+                        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Audio firmware version {0}.", BuildID))
                     End If
 
                     If Res = 1 Then
                         Res = TestEngine.teGetBuildId(mHandle, 2, BuildID)
                         If Res = 1 Then
-                            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("Apps0 firmware version {0}.", BuildID))
+                            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Apps0 firmware version {0}.", BuildID))
                         End If
                     End If
 
                     If Res = 1 Then
                         Res = TestEngine.teGetBuildId(mHandle, 3, BuildID)
                         If Res = 1 Then
-                            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("Apps1 firmware version {0}.", BuildID))
+                            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Apps1 firmware version {0}.", BuildID))
                         End If
                     End If
 
                     If Res <> 1 Then
-                        mReporter.Report(IReporter.ReportWindows.Errors, "Failed call to teGetBuildId")
+                        mReporter.Report(IReporter.ReportWindows.LOG, "Failed call to teGetBuildId")
                     End If
                 End If
             End If

@@ -29,8 +29,8 @@ Public MustInherit Class PioTestBanked
         If retVal = 1 Then
             retVal = TestEngine.tePioGet(TestEngine.TestEngineHandle, mBank, mDirection, mValue)
             If retVal = 1 Then
-                mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Direction: " & HEX_FORMAT_32, mDirection)
-                mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Values:    " & HEX_FORMAT_32, mValue)
+                mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Direction: " & HEX_FORMAT_32, mDirection)
+                mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Values:    " & HEX_FORMAT_32, mValue)
             End If
         End If
         Return retVal
@@ -139,10 +139,10 @@ Public Class ReadAdcTest
         Dim ret As Integer = TestEngine.teAdcGet(TestEngine.TestEngineHandle, Parameters(0).Value, Parameters(1).Value, Parameters(2).Value, adcValue)
         If (ret = 1) Then
             ' The value is unpadded hex, for example 1023 shows as 0x3FF.
-            mReporter.Report(IReporter.ReportWindows.Upper, String.Format("ADC {0} value: 0x{1:X}", Parameters(0).Value, adcValue))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("ADC {0} value: 0x{1:X}", Parameters(0).Value, adcValue))
             Return ret
         Else
-            mReporter.Report(IReporter.ReportWindows.Upper, String.Format("ADC {0} could not be read", Parameters(0).Value))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("ADC {0} could not be read", Parameters(0).Value))
             Return ret
         End If
     End Function
@@ -161,10 +161,10 @@ Public Class ReadCSenseTest
         Dim csenseValue As System.UInt32
         Dim ret As Integer = TestEngine.teCapacitiveSensorRead(TestEngine.TestEngineHandle, Parameters(0).Value, csenseValue)
         If (ret = 1) Then
-            mReporter.Report(IReporter.ReportWindows.Upper, String.Format("Capacitive Sense Pad {0} value: 0x{1:X}", Parameters(0).Value, csenseValue))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("Capacitive Sense Pad {0} value: 0x{1:X}", Parameters(0).Value, csenseValue))
             Return ret
         Else
-            mReporter.Report(IReporter.ReportWindows.Upper, String.Format("Capacitive Sense Pad {0} could not be read", Parameters(0).Value))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("Capacitive Sense Pad {0} could not be read", Parameters(0).Value))
             Return ret
         End If
     End Function
@@ -201,10 +201,10 @@ Public Class CheckLicenseTest
         If (ret = 1) Then
             For index = 0 To licenseList.GetUpperBound(0)
                 ' Zero means unlicensed; any other byte counts as licensed.
-                mReporter.Report(IReporter.ReportWindows.Upper, String.Format("Feature {0} is {1}.", licenseList(index), If(results(index) = 0, "unlicensed", "licensed")))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("Feature {0} is {1}.", licenseList(index), If(results(index) = 0, "unlicensed", "licensed")))
             Next
         Else
-            mReporter.Report(IReporter.ReportWindows.Upper, String.Format("{0} FAILED", Name))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0} FAILED", Name))
         End If
         Return ret
     End Function

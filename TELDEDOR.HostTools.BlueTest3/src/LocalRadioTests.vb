@@ -150,24 +150,24 @@ Public Class RadTxEnhancedTest
       ' LE has 40 channels (0-39) and BR/EDR has 79 (0-78). The LE case must be tested first
       ' because any channel that passes it also passes the BR/EDR limit.
       If lIsLe AndAlso lChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
         lResult = 0
       ElseIf lChannel > 78 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
         lResult = 0
       ElseIf Not ValidatePktPayloadLen(Parameters.Item(1).DisplayForm(0), lTxLength, lPayloadLength) Then
         lResult = 0
       ElseIf lHopOffset > MAX_HOP_OFFSET Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Hop offset must be <= {0}", MAX_HOP_OFFSET))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Hop offset must be <= {0}", MAX_HOP_OFFSET))
         lResult = 0
       ElseIf lNumEdgeChannels > MAX_EDGE_CHANNELS Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
         lResult = 0
       ElseIf lLTAddress > 7 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: LT Address must be <= {0}", 7))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", 7))
         lResult = 0
       ElseIf lPowerIndexBr > 11 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Power must be <= {0}", 11))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", 11))
         lResult = 0
       End If
     End If
@@ -295,24 +295,24 @@ Public Class RadRxEnhancedTest
 
     If lResult = 1 Then
       If lIsLe AndAlso mChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
         lResult = 0
       ElseIf mChannel > 78 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
         lResult = 0
       ElseIf Not ValidatePktPayloadLen(Parameters.Item(1).DisplayForm(0), lRxLength, mPayloadBytes) Then
         lResult = 0
       ElseIf mHopOffset > MAX_HOP_OFFSET Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Hop offset must be <= {0}", MAX_HOP_OFFSET))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Hop offset must be <= {0}", MAX_HOP_OFFSET))
         lResult = 0
       ElseIf mNumEdgeChannels > MAX_EDGE_CHANNELS Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
         lResult = 0
       ElseIf lLTAddress > 7 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: LT Address must be <= {0}", 7))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", 7))
         lResult = 0
       ElseIf lRxSwGain > MAX_RX_SW_GAIN Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: RX SW Gain must be <= {0}", MAX_RX_SW_GAIN))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: RX SW Gain must be <= {0}", MAX_RX_SW_GAIN))
         lResult = 0
       End If
     End If
@@ -339,7 +339,7 @@ Public Class RadRxEnhancedTest
         ' without it.
         ContinuousEnabled = mReceiveType = SignalType.BURSTING
         If Not ContinuousEnabled Then
-          mReporter.Report(IReporter.ReportWindows.Main, "NOTE: RX stats are not reported for continuous receive")
+          mReporter.Report(IReporter.ReportWindows.RESULTS, "NOTE: RX stats are not reported for continuous receive")
         End If
         mRadStopRequired = True
         If mHopOffset = 0 Then
@@ -376,17 +376,17 @@ Public Class RadRxEnhancedTest
       If (mPacketLimit > 0) AndAlso (mTotalPktsRxd >= mPacketLimit) Then
         lResult = teRadStop(TestEngine.TestEngineHandle)
         If lResult = 1 Then
-          mReporter.Report(IReporter.ReportWindows.Command, String.Format("{0} stopped", Me.Name))
+          mReporter.Report(IReporter.ReportWindows.LOG, String.Format("{0} stopped", Me.Name))
           mRadStopRequired = False
         Else
-          mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Failed to stop {0}", Me.Name))
+          mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to stop {0}", Me.Name))
         End If
         ' Polling ends even when the stop fails. mRadStopRequired then stays True, so the next
         ' StopIfRequired can still stop the radio.
         ContinuousEnabled = False
       End If
     Else
-      mReporter.Report(IReporter.ReportWindows.Command, "ERROR: Failed to get RX stats")
+      mReporter.Report(IReporter.ReportWindows.LOG, "ERROR: Failed to get RX stats")
       ContinuousEnabled = False
     End If
     Return lResult
@@ -403,7 +403,7 @@ Public Class RadRxEnhancedTest
 
   ''' <summary>
   ''' Reads the latest RX stats, adds them to the running totals, and prints either per-poll
-  ''' details with totals (Main window) or a BER summary (Rep1).
+  ''' details with totals (RESULTS window) or a BER summary (TEST_SPECIFIC).
   ''' </summary>
   Private Function GetRxStats() As Integer
     Dim lResult As Integer
@@ -426,27 +426,27 @@ Public Class RadRxEnhancedTest
       mTotalCrcErrs += lCrcErrors
       mTotalBitErrs += lBitErrors
 
-      If mReporter.ActiveReportWindow = IReporter.ReportWindows.Main Then
+      If mReporter.ActiveReportWindow = IReporter.ReportWindows.RESULTS Then
         'Continuous RX stats
         If mHopOffset = 0 Then
-          mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Channel: ", mChannel))
+          mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Channel: ", mChannel))
         Else
-          mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}", "Channel: Hopping"))
+          mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}", "Channel: Hopping"))
         End If
-        mReporter.Report(IReporter.ReportWindows.Main, "----------------------------------------------------------------------")
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Packets received: ", lNumPackets.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Access code errors: ", lAcCorrelationErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "HEC errors: ", lHecErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "CRC errors: ", lCrcErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Bit errors:", lBitErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "RSSI (dBm): ", lRssi.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, "----------------------------------------------------------------------")
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Total Packets received: ", mTotalPktsRxd.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Total Access code errors: ", mTotalAcErrs.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Total HEC errors: ", mTotalHecErrs.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Total CRC errors: ", mTotalCrcErrs.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, String.Format("{0,-26}{1}", "Total Bit errors:", mTotalBitErrs.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Main, "======================================================================")
+        mReporter.Report(IReporter.ReportWindows.RESULTS, "----------------------------------------------------------------------")
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Packets received: ", lNumPackets.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Access code errors: ", lAcCorrelationErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "HEC errors: ", lHecErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "CRC errors: ", lCrcErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Bit errors:", lBitErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "RSSI (dBm): ", lRssi.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, "----------------------------------------------------------------------")
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Total Packets received: ", mTotalPktsRxd.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Total Access code errors: ", mTotalAcErrs.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Total HEC errors: ", mTotalHecErrs.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Total CRC errors: ", mTotalCrcErrs.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("{0,-26}{1}", "Total Bit errors:", mTotalBitErrs.ToString()))
+        mReporter.Report(IReporter.ReportWindows.RESULTS, "======================================================================")
       Else
         'Cumulative RX stats
         Dim lBerString As String = "NAN"
@@ -457,23 +457,23 @@ Public Class RadRxEnhancedTest
           lBerString = String.Format("{0:f2}", mTotalBitErrs / CDbl((mPayloadBytes * 8) * mTotalPktsRxd) * 100)
         End If
 
-        ' Rep1 is cleared on each poll so it holds only the latest snapshot. The Main window
+        ' TEST_SPECIFIC is cleared on each poll so it holds only the latest snapshot. RESULTS
         ' instead keeps appending per-poll and total lines.
-        mReporter.Clear(IReporter.ReportWindows.Rep1)
+        mReporter.Clear(IReporter.ReportWindows.TEST_SPECIFIC)
         If mHopOffset = 0 Then
-          mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "Channel: ", mChannel))
+          mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "Channel: ", mChannel))
         Else
-          mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}", "Channels: Hopping"))
+          mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}", "Channels: Hopping"))
         End If
-        mReporter.Report(IReporter.ReportWindows.Rep1, "----------------------------------------------------------------------")
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "BER (%):", lBerString))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "Packets received: ", lNumPackets.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "Access code errors: ", lAcCorrelationErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "HEC errors: ", lHecErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "CRC errors: ", lCrcErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "Bit errors:", lBitErrors.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, String.Format("{0,-23}{1}", "RSSI (dBm): ", lRssi.ToString()))
-        mReporter.Report(IReporter.ReportWindows.Rep1, "======================================================================")
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, "----------------------------------------------------------------------")
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "BER (%):", lBerString))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "Packets received: ", lNumPackets.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "Access code errors: ", lAcCorrelationErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "HEC errors: ", lHecErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "CRC errors: ", lCrcErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "Bit errors:", lBitErrors.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, String.Format("{0,-23}{1}", "RSSI (dBm): ", lRssi.ToString()))
+        mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, "======================================================================")
       End If
     End If
 
@@ -602,16 +602,16 @@ Public Class RadLeTxBurstTest
       ' LE has 40 channels (0-39); power indices run from 0 to 11. Both limits match the ranges
       ' shown in the parameter labels.
       If lChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Channel must be <= {0}", 39))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0}", 39))
         lResult = 0
       ElseIf lPower > 11 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Power must be <= {0}", 11))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", 11))
         lResult = 0
       ElseIf lPacketType >= PacketType.QHS_P2 AndAlso lPayloadLength > 1023 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Payload length for QHS packets must be <= {0}", 1023))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for QHS packets must be <= {0}", 1023))
         lResult = 0
       ElseIf lPacketType < PacketType.QHS_P2 AndAlso lPayloadLength > 255 Then
-        mReporter.Report(IReporter.ReportWindows.Command, String.Format("ERROR: Payload length for LE packets must be <= {0}", 255))
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for LE packets must be <= {0}", 255))
         lResult = 0
       End If
 

@@ -33,7 +33,7 @@ Public Class RadPowerTableGetTest
         If lResult = 1 Then
             'Check to see whether length of returned parameter is correct
             If lLength <> lNumBytes Then
-                mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected {1}, got {2}", 1540, lNumBytes, lLength))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected {1}, got {2}", 1540, lNumBytes, lLength))
                 lResult = 0
             Else
                 ' The tag holds a single byte, which is the number of active levels.
@@ -41,7 +41,7 @@ Public Class RadPowerTableGetTest
 
                 ' 12 levels is the most a 240-byte table can hold at 20 bytes per entry.
                 If lNumLevels > 12 Then
-                    mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Number of active power levels ({0}) exceeds max ({1})", lNumLevels, 12))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Number of active power levels ({0}) exceeds max ({1})", lNumLevels, 12))
                     lResult = 0
                 Else
                     ' Stays empty for zero levels, so the count line then has no entry range.
@@ -72,7 +72,7 @@ Public Class RadPowerTableGetTest
             If lResult = 1 Then
                 'Check to see whether length of returned parameter is correct
                 If lLength = 0 Or lLength Mod 20 <> 0 Then
-                    mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
                     lResult = 0
                 Else
                     mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Adjustable power settings:    Atten  Mag    Exp"))
@@ -181,22 +181,22 @@ Public Class RadPowerTableSetTest
         ' 11 is the fixed upper bound; the bound for the table actually stored is checked
         ' after the read.
         If lEntryIndex > 11 Then
-            mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Table entry must be <= {0}", 11))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Table entry must be <= {0}", 11))
             lResult = 0
         End If
 
         If lAttenValue > MAX_PA_ATTEN Then
-            mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Atten value must be <= 0x{0:X2}", MAX_PA_ATTEN))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Atten value must be <= 0x{0:X2}", MAX_PA_ATTEN))
             lResult = 0
         End If
 
         If lMagValue > MAX_MAG Then
-            mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Mag value must be <= 0x{0:X2}", MAX_MAG))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Mag value must be <= 0x{0:X2}", MAX_MAG))
             lResult = 0
         End If
 
         If lExpValue > MAX_EXP Then
-            mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Exp value must be <= 0x{0:X2}", MAX_EXP))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Exp value must be <= 0x{0:X2}", MAX_EXP))
             lResult = 0
         End If
 
@@ -209,10 +209,10 @@ Public Class RadPowerTableSetTest
             lResult = teNvmTagRead(TestEngine.TestEngineHandle, 1539, lNumBytes, lData, lLength)
 
             If lResult <> 1 Then
-                mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM read failed for tag ID {0}", 1539))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read failed for tag ID {0}", 1539))
                 'Check to see whether length of returned parameter is correct
             ElseIf lLength = 0 Or lLength Mod 20 <> 0 Then
-                mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
                 lResult = 0
             Else
                 ' e.g. a 160-byte table gives 8 levels, valid entries 0-7.
@@ -221,7 +221,7 @@ Public Class RadPowerTableSetTest
                 ' Byte minus an Integer literal is an Integer, and lNumLevels is at least 1
                 ' here, so this cannot underflow.
                 If lEntryIndex > lNumLevels - 1 Then
-                    mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Table entry must be <= {0}", lNumLevels - 1))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Table entry must be <= {0}", lNumLevels - 1))
                     lResult = 0
                 Else
                     ' Update the relevant value in the data array
@@ -241,7 +241,7 @@ Public Class RadPowerTableSetTest
                     lResult = teNvmTagWrite(TestEngine.TestEngineHandle, 1539, lNumBytes, lData)
 
                     If lResult <> 1 Then
-                        mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM write failed for tag ID {0}", 1539))
+                        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM write failed for tag ID {0}", 1539))
                     End If
                 End If
             End If
@@ -255,7 +255,7 @@ Public Class RadPowerTableSetTest
                 lResult = teNvmTagWrite(TestEngine.TestEngineHandle, NVM_TAG_ID_RADIO_TEMP_COMP_POWER_TABLE_N_ROWS, lNumBytes, lData)
 
                 If lResult <> 1 Then
-                    mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: NVM write failed for tag ID {0}", NVM_TAG_ID_RADIO_TEMP_COMP_POWER_TABLE_N_ROWS))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM write failed for tag ID {0}", NVM_TAG_ID_RADIO_TEMP_COMP_POWER_TABLE_N_ROWS))
                 Else
                     ' Set only on success, so a failed write is tried again on the next run.
                     mTempCompDisabled = True
@@ -269,7 +269,7 @@ Public Class RadPowerTableSetTest
                 lResult = hciReset(TestEngine.TestEngineHandle)
 
                 If lResult <> 1 Then
-                    mReporter.Report(IReporter.ReportWindows.ERROR, "ERROR: HCI reset failed")
+                    mReporter.Report(IReporter.ReportWindows.LOG, "ERROR: HCI reset failed")
                 End If
             Else
                 ' Rerunning the recorded TX test takes the place of the HCI reset.
@@ -278,7 +278,7 @@ Public Class RadPowerTableSetTest
                 If lResult = 1 Then
                     mReporter.Report(IReporter.ReportWindows.LOG, String.Format("{0} restarted", mRunningTxTest.Name))
                 Else
-                    mReporter.Report(IReporter.ReportWindows.ERROR, String.Format("ERROR: Failed to restart {0}", mRunningTxTest.Name))
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to restart {0}", mRunningTxTest.Name))
                     ' Cleared so that later runs fall back to an HCI reset.
                     mRunningTxTest = Nothing
                 End If

@@ -19,8 +19,8 @@ Public MustInherit Class PioTest16
         retVal = TestEngine.bccmdGetPio(TestEngine.TestEngineHandle, lDirection, lValue)
         If retVal = 1 Then
             mValue = lValue
-            mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Direction: " & HEX_FORMAT_16, lDirection)
-            mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Values:    " & HEX_FORMAT_16, mValue)
+            mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Direction: " & HEX_FORMAT_16, lDirection)
+            mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Values:    " & HEX_FORMAT_16, mValue)
         End If
         Return retVal
     End Function

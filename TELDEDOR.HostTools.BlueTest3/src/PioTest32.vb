@@ -18,8 +18,8 @@ Public MustInherit Class PioTest32
         SetReport("") 'Reset report back to default
         retVal = TestEngine.bccmdGetPio32(TestEngine.TestEngineHandle, lDirection, mValue)
         If retVal = 1 Then
-            mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Direction: " & HEX_FORMAT_32, lDirection)
-            mReporter.ReportBits(IReporter.ReportWindows.Upper, "PIO Values:    " & HEX_FORMAT_32, mValue)
+            mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Direction: " & HEX_FORMAT_32, lDirection)
+            mReporter.ReportBits(IReporter.ReportWindows.RESULTS, "PIO Values:    " & HEX_FORMAT_32, mValue)
         End If
         Return retVal
     End Function

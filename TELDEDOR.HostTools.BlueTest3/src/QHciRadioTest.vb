@@ -379,7 +379,7 @@ Public MustInherit Class QHciRadioTest
                 mRadStopRequired = False
                 mRunningTxTest = Nothing
             Else
-                mReporter.Report(IReporter.ReportWindows.ERROR_WND, "ERROR: Failed to stop radio test")
+                mReporter.Report(IReporter.ReportWindows.LOG, "ERROR: Failed to stop radio test")
             End If
 
         End If
@@ -434,7 +434,7 @@ Public MustInherit Class QHciRadioTest
         For LoopIdx = 0 To 4
             aChannels(LoopIdx) = CByte(Parameters(LoopIdx).Value)
             If (aChannels(LoopIdx) > MAX_BREDR_CHANNEL) Then
-                mReporter.Report(IReporter.ReportWindows.ERROR_WND, _
+                mReporter.Report(IReporter.ReportWindows.LOG, _
                                  String.Format("ERROR: Channels must be <= {0}", MAX_BREDR_CHANNEL))
                 Status = False
                 Exit For
@@ -463,10 +463,10 @@ Public MustInherit Class QHciRadioTest
         ' Any status other than 1 from the length lookup is reported as an unknown packet
         ' type.
         If (Global.TestEngine.teRadGetMaxPayloadLen(aPktTypeId, MaxPayloadLen) <> 1) Then
-            mReporter.Report(IReporter.ReportWindows.ERROR_WND, String.Format("ERROR: Packet type {0} is unknown", aPktTypeId))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Packet type {0} is unknown", aPktTypeId))
         ElseIf (aPayloadBytes > MaxPayloadLen) Then
             ' aPktTypeName is used only in this message.
-            mReporter.Report(IReporter.ReportWindows.ERROR_WND, String.Format("ERROR: Payload bytes must be <= {0} for packet type {1}", MaxPayloadLen, aPktTypeName))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload bytes must be <= {0} for packet type {1}", MaxPayloadLen, aPktTypeName))
         Else
             Status = True
         End If

@@ -71,10 +71,10 @@ Public Class RadRxContStartTest
             ' LE channels run 0-39 and BR/EDR channels 0-78. The LE check comes first, so an LE
             ' channel that passes it also passes the BR/EDR limit.
             If (mTechType = RadRxContStartTest.TechType.LE) AndAlso (mChannel > &H27) Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Channel must be <= {&H27} for LE RX")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27} for LE RX")
                 Status = 0
             ElseIf mChannel > &H4E Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Channel must be <= {&H4E} for BR/EDR RX")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H4E} for BR/EDR RX")
                 Status = 0
             End If
         End If
@@ -108,9 +108,9 @@ Public Class RadRxContStartTest
         ' the receive.
         Status = Global.TestEngine.teRadRxGetRssi(TestEngine.TestEngineHandle, mTechType, mChannel, mNumSamples, Rssi)
         If Status = 1 Then
-            mReporter.Report(IReporter.ReportWindows.Console, $"RSSI (dBm): {Rssi.ToString()}")
+            mReporter.Report(IReporter.ReportWindows.LOG, $"RSSI (dBm): {Rssi.ToString()}")
         Else
-            mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Failed to get RSSI")
+            mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Failed to get RSSI")
             ' One failed RSSI read ends the periodic reports until the test is started again.
             ContinuousEnabled = False
         End If
@@ -197,16 +197,16 @@ Public Class RadTxContStartTest
         LeTx = (Type >= RadTxContStartTest.TransmitType.LE_CW) AndAlso (Type <= RadTxContStartTest.TransmitType.LE2M_PATTERN)
         If Status = 1 Then
             If (LeTx) AndAlso (Channel > &H27) Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Channel must be <= {&H27} for LE TX")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27} for LE TX")
                 Status = 0
             ElseIf (Channel > &H4E) Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Channel must be <= {&H4E} for BR/EDR/QHS TX")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H4E} for BR/EDR/QHS TX")
                 Status = 0
             ElseIf Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Power must be <= {&HB}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {&HB}")
                 Status = 0
             ElseIf (PatternBits < 1) OrElse (PatternBits > &H20) Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Packet length must be 1 - 32")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Packet length must be 1 - 32")
                 Status = 0
             End If
         End If
@@ -296,12 +296,12 @@ Public Class RadTxPktStartTest
 
         If Status = 1 Then
             If Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Power must be <= {&HB}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {&HB}")
                 Status = 0
             ElseIf Not ValidatePktPayloadLen(Parameters(6).DisplayForm()(0), PktType, PayloadLen) Then
                 Status = 0
             ElseIf LtAddress > &H7 Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: LT Address must be <= {&H7}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {&H7}")
                 Status = 0
             End If
         End If
@@ -391,7 +391,7 @@ Public Class RadRxPktStartTest
             If Not ValidatePktPayloadLen(Parameters(6).DisplayForm()(0), PktType, PayloadLen) Then
                 Status = 0
             ElseIf LtAddress > &H7 Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: LT Address must be <= {&H7}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {&H7}")
                 Status = 0
             End If
         End If
@@ -401,7 +401,7 @@ Public Class RadRxPktStartTest
             ' the start is not attempted.
             Status = Global.TestEngine.teRadRxPktCfg(TestEngine.TestEngineHandle, mPacketLimit)
             ' In VB a comparison binds tighter than Not, so this reads as Not (Status = 1).
-            If Not Status = 1 Then mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: teRadRxPktCfg FAILED")
+            If Not Status = 1 Then mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: teRadRxPktCfg FAILED")
         End If
 
         If Status = 1 Then
@@ -445,18 +445,18 @@ Public Class RadRxPktStartTest
             If (mPacketLimit > 0) AndAlso (mTotalPktsRxdAllChannels >= mPacketLimit) Then
                 Status = Global.TestEngine.teRadStop(TestEngine.TestEngineHandle)
                 If Status = 1 Then
-                    mReporter.Report(IReporter.ReportWindows.Error, $"{Me.Name} stopped")
+                    mReporter.Report(IReporter.ReportWindows.LOG, $"{Me.Name} stopped")
                     ' The stop flag is cleared only when the stop succeeds. After a failed stop it
                     ' stays set for the next StopIfRequired.
                     QHciRadioTest.mRadStopRequired = False
                 Else
-                    mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Failed to stop {Me.Name}")
+                    mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Failed to stop {Me.Name}")
                 End If
                 ' Polling ends whether the stop succeeded or failed.
                 ContinuousEnabled = False
             End If
         Else
-            mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Failed to get RX stats")
+            mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Failed to get RX stats")
             ContinuousEnabled = False
         End If
 
@@ -529,7 +529,7 @@ Public Class RadQhsStartTest
         ' Channels 0, 12 and 39 only produce a warning; the test still starts on them.
         Select Case aChannel
             Case &H0, &HC, &H27
-                mReporter.Report(IReporter.ReportWindows.Error, "WARNING: QHS is not supported for channels 0, 12 and 39 in end user scenarios. Therefore, product certification testing should not be performed with QHS on these channels.")
+                mReporter.Report(IReporter.ReportWindows.LOG, "WARNING: QHS is not supported for channels 0, 12 and 39 in end user scenarios. Therefore, product certification testing should not be performed with QHS on these channels.")
         End Select
     End Sub
 
@@ -557,13 +557,13 @@ Public Class RadQhsStartTest
         If Status = 1 Then
             ' Every QHS mode, TX or RX, is limited to LE channels 0-39.
             If mChannels(0) > &H27 Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Channel must be <= {&H27}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27}")
                 Status = 0
             ElseIf PayloadLen > MAX_PAYLOAD_LEN Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Payload length must be <= {MAX_PAYLOAD_LEN}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Payload length must be <= {MAX_PAYLOAD_LEN}")
                 Status = 0
             ElseIf Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: TX power must be <= {&HB}")
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: TX power must be <= {&HB}")
                 Status = 0
             End If
         End If
@@ -601,7 +601,7 @@ Public Class RadQhsStartTest
         ' QHS receive uses one channel, so single-channel statistics are polled.
         Status = GetRxStats(StatsMode.SINGLE_CHANNEL)
         If Status <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Error, $"ERROR: Failed to get RX stats")
+            mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Failed to get RX stats")
             ContinuousEnabled = False
         End If
 

@@ -30,13 +30,13 @@ Public Class RadTxCwStartTest
 
         ' Validate parameters
         If (Channel > MAX_BREDR_CHANNEL) Then
-            mReporter.Report(IReporter.ReportWindows.ERROR_WND, _
+            mReporter.Report(IReporter.ReportWindows.LOG, _
                              String.Format("ERROR: Channel must be <= {0}", MAX_BREDR_CHANNEL))
             ' Status 0 skips the start and is returned as the failure.
             Status = 0
 
         ElseIf (Power > MAX_POWER_LEVEL) Then
-            mReporter.Report(IReporter.ReportWindows.ERROR_WND, _
+            mReporter.Report(IReporter.ReportWindows.LOG, _
                              String.Format("ERROR: Power must be <= {0}", MAX_POWER_LEVEL))
             Status = 0
         End If

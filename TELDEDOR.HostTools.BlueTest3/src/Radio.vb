@@ -40,12 +40,12 @@ Public MustInherit Class RadioTest
     Protected Function CheckValueRangeAndCorrect(ByVal aLabel As String, ByVal aValue As Long,
                                                  ByVal aMin As Long, ByVal aMax As Long) As Long
         If aValue > aMax Then
-            mReporter.Report(CType(2, IReporter.ReportWindows),
+            mReporter.Report(IReporter.ReportWindows.LOG,
                              String.Format("Warning: ""{0}"" value ({1}) is out of range ({2} - {3}). " &
                                            "Value sent will be set to maximum.", aLabel, aValue, aMin, aMax))
             Return aMax
         ElseIf aValue < aMin Then
-            mReporter.Report(CType(2, IReporter.ReportWindows),
+            mReporter.Report(IReporter.ReportWindows.LOG,
                              String.Format("Warning: ""{0}"" value ({1}) is out of range ({2} - {3}). " &
                                            "Value sent will be set to minimum.", aLabel, aValue, aMin, aMax))
             Return aMin
@@ -163,17 +163,17 @@ Public MustInherit Class BerTest
         retVal = TestEngine.hqGetBer(TestEngine.TestEngineHandle,
                                      1000, mDataArrayUI)
         If retVal = 1 Then
-            If mReporter.ActiveReportWindow = IReporter.ReportWindows.Upper Then
-                mReporter.Report(IReporter.ReportWindows.Upper, "Bits received:            " & Format(mDataArrayUI(0), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Bits in error:            " & Format(mDataArrayUI(1), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Access code bit errors:   " & Format(mDataArrayUI(2), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Packets received:         " & Format(mDataArrayUI(3), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Packets expected:         " & Format(mDataArrayUI(4), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Packets w/ header error:  " & Format(mDataArrayUI(5), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Packets w/ CRC error:     " & Format(mDataArrayUI(6), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Packets w/ uncorr errors: " & Format(mDataArrayUI(7), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "Sync timeouts:            " & Format(mDataArrayUI(8), "D"))
-                mReporter.Report(IReporter.ReportWindows.Upper, "==================================")
+            If mReporter.ActiveReportWindow = IReporter.ReportWindows.RESULTS Then
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Bits received:            " & Format(mDataArrayUI(0), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Bits in error:            " & Format(mDataArrayUI(1), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Access code bit errors:   " & Format(mDataArrayUI(2), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Packets received:         " & Format(mDataArrayUI(3), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Packets expected:         " & Format(mDataArrayUI(4), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Packets w/ header error:  " & Format(mDataArrayUI(5), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Packets w/ CRC error:     " & Format(mDataArrayUI(6), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Packets w/ uncorr errors: " & Format(mDataArrayUI(7), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "Sync timeouts:            " & Format(mDataArrayUI(8), "D"))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, "==================================")
             Else 'Lower window
                 ' Percentage of received bits in error, for example 25 errors in 10000 bits gives
                 ' 0.25. With no bits received, floating division gives NaN or Infinity instead of
@@ -183,8 +183,8 @@ Public MustInherit Class BerTest
                 ' Every 14 rows the lower window is cleared and the header reprinted. Upper-window
                 ' reports do not advance the count.
                 If mBerCount = 0 Then
-                    mReporter.Clear(IReporter.ReportWindows.Lower)
-                    mReporter.Report(IReporter.ReportWindows.Lower, "%BER  #Bit    #ACErr  #RPkt   #EPkt   #Hdr    #CRC    #Uncorr #Sync")
+                    mReporter.Clear(IReporter.ReportWindows.TEST_SPECIFIC)
+                    mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, "%BER  #Bit    #ACErr  #RPkt   #EPkt   #Hdr    #CRC    #Uncorr #Sync")
                 End If
 
                 Dim reportLine As String
@@ -199,7 +199,7 @@ Public MustInherit Class BerTest
                 reportLine = reportLine & String.Format("{0,-8:d}", mDataArrayUI(6))
                 reportLine = reportLine & String.Format("{0,-8:d}", mDataArrayUI(7))
                 reportLine = reportLine & String.Format("{0,-8:d}", mDataArrayUI(8))
-                mReporter.Report(IReporter.ReportWindows.Lower, reportLine)
+                mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, reportLine)
                 mBerCount += 1
                 If mBerCount = 14 Then mBerCount = 0
             End If

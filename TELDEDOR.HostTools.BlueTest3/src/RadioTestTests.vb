@@ -103,7 +103,7 @@ Public Class CfgPktTest
 
         ' A size equal to the maximum is allowed. For example, DH3 accepts 183 and refuses 184.
         If lPacketSize > lMaxPacketSize Then
-            mReporter.Report(IReporter.ReportWindows.WARNING, String.Format("ERROR: Packet Size for {0} must be <= {1}", Parameters(0).DisplayForm()(0), lMaxPacketSize))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Packet Size for {0} must be <= {1}", Parameters(0).DisplayForm()(0), lMaxPacketSize))
             ' Returns 0 without calling the chip, so nothing is configured.
             lReturn = 0
         Else
@@ -271,14 +271,14 @@ Public Class RadioStatusTest
             lId = hqGetRadioStatus(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
         End If
         If lId = Test.c_host_Clean_Exit Then
-            mReporter.Report(IReporter.ReportWindows.RESULT, "Radio Status Report:")
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal transmission level:       {0}", lStatus(0)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    External transmission level:       {0}", lStatus(1)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal receiver gain:            {0}", lStatus(2)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal receiver attenuation:     {0}", lStatus(3)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Local oscillator level:            {0}", lStatus(4)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    IQ trim:                      0x{0:X4}", lStatus(5)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Signal/image ratio for IQ trim:    {0}", lStatus(6)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, "Radio Status Report:")
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal transmission level:       {0}", lStatus(0)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    External transmission level:       {0}", lStatus(1)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal receiver gain:            {0}", lStatus(2)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal receiver attenuation:     {0}", lStatus(3)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Local oscillator level:            {0}", lStatus(4)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    IQ trim:                      0x{0:X4}", lStatus(5)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Signal/image ratio for IQ trim:    {0}", lStatus(6)))
         End If
         Return lId
     End Function
@@ -302,17 +302,17 @@ Public Class RadioStatusFullTest
             lId = hqGetRadioStatusArray(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
         End If
         If lId = Test.c_host_Clean_Exit Then
-            mReporter.Report(IReporter.ReportWindows.RESULT, "Radio Status Full Report:")
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal transmission level:       {0}", lStatus(0)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    External transmission level:       {0}", lStatus(1)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal receiver gain:            {0}", lStatus(2)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Local oscillator level:            {0}", lStatus(3)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    IQ trim:                      0x{0:X4}", lStatus(4)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Signal/image ratio for IQ trim:    {0}", lStatus(5)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Internal receiver attenuation:     {0}", lStatus(6)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Local Oscillator Amplitude:        {0}", lStatus(7)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Frequency Error:              0x{0:X4}", lStatus(8)))
-            mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("    Receive Frequency Error:           {0}", lStatus(9)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, "Radio Status Full Report:")
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal transmission level:       {0}", lStatus(0)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    External transmission level:       {0}", lStatus(1)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal receiver gain:            {0}", lStatus(2)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Local oscillator level:            {0}", lStatus(3)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    IQ trim:                      0x{0:X4}", lStatus(4)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Signal/image ratio for IQ trim:    {0}", lStatus(5)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal receiver attenuation:     {0}", lStatus(6)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Local Oscillator Amplitude:        {0}", lStatus(7)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Frequency Error:              0x{0:X4}", lStatus(8)))
+            mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Receive Frequency Error:           {0}", lStatus(9)))
         End If
         Return lId
     End Function
@@ -378,7 +378,7 @@ Public MustInherit Class RxDataTest
         If lId = c_host_Clean_Exit Then
             Dim lReport As String
             lReport = String.Format("RXPKTSTATS: NP: {0}, NGP: {1}, NCP: {2}, RSSI: {3},{4}.", mDataArrayUS(0), mDataArrayUS(1), mDataArrayUS(2), mDataArrayUS(3), mDataArrayUS(4))
-            mReporter.Report(IReporter.ReportWindows.RESULT, lReport)
+            mReporter.Report(IReporter.ReportWindows.RESULTS, lReport)
         End If
         Return lId
     End Function
@@ -477,7 +477,7 @@ Public Class RxStart2Test
         Dim lId As Integer = hqGetRssi(TestEngine.TestEngineHandle, 1000, RSSI_SAMPLES, mDataArrayUS)
         If lId = c_host_Clean_Exit Then
             For lRssiIdx As UInt16 = 0 To RSSI_SAMPLES - 1
-                mReporter.Report(IReporter.ReportWindows.RESULT, String.Format("RSSI: {0}.", mDataArrayUS(lRssiIdx)))
+                mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("RSSI: {0}.", mDataArrayUS(lRssiIdx)))
             Next
 
         End If

@@ -29,17 +29,17 @@ Public Class StartAudioLoopbackTest : Inherits AudioLoopbackTest
 
         Ret = Global.TestEngine.teAudioOpenSource(TestEngine.TestEngineHandle, lSource, lSourceChannel, lp.SourceId)
         If Ret <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to open audio source for channel {0}.", lSourceChannel))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to open audio source for channel {0}.", lSourceChannel))
             Return Ret
         End If
         Ret = Global.TestEngine.teAudioOpenSink(TestEngine.TestEngineHandle, lSink, lSinkChannel, lp.SinkId)
         If Ret <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to open audio sink for channel {0}.", lSinkChannel))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to open audio sink for channel {0}.", lSinkChannel))
             Return Ret
         End If
         Ret = Global.TestEngine.teAudioConnect(TestEngine.TestEngineHandle, lp.SourceId, lp.SinkId, lp.TransformId)
         If Ret <> 1 Then
-            mReporter.Report(IReporter.ReportWindows.Information2, String.Format("ERROR: Failed to connect audio between source channel {0} and sink channel {1}.", lSourceChannel, lSinkChannel))
+            mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Failed to connect audio between source channel {0} and sink channel {1}.", lSourceChannel, lSinkChannel))
         End If
 
         Return Ret

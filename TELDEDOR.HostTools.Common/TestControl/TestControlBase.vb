@@ -28,7 +28,7 @@ Namespace TestControl
         Private mTransport As Global.TELDEDOR.HostTools.Common.Transport.ITransport
         Private mDevice As IDeviceControl
         Private mContinuousTest As TestBase
-        Private mActiveWindow As IReporter.ReportWindows = IReporter.ReportWindows.Main
+        Private mActiveWindow As IReporter.ReportWindows = IReporter.ReportWindows.RESULTS
         Private mFilling As Boolean
 
         ''' <summary>Raised by Connect once the tests for the connected chip are shown.</summary>
@@ -144,13 +144,13 @@ Namespace TestControl
                 lError = "the device could not be configured"
             End If
             If lError IsNot Nothing Then
-                Report(IReporter.ReportWindows.Control, "Connection failed: " & lError)
+                Report(IReporter.ReportWindows.LOG, "Connection failed: " & lError)
                 ResetUI()
                 Return False
             End If
             DefineTests()
             ResetUI()
-            Report(IReporter.ReportWindows.Control, "Connected to " & mTransport.Port)
+            Report(IReporter.ReportWindows.LOG, "Connected to " & mTransport.Port)
             RaiseEvent ConnectionSuccess(Me, EventArgs.Empty)
             Return True
         End Function
@@ -249,7 +249,7 @@ Namespace TestControl
         Protected Overridable Function ReportTestValidity(ByVal aTheTest As TestBase) As Boolean
             ReportTestValidity = aTheTest.GetExecuteValidity()
             If Not ReportTestValidity AndAlso aTheTest IsNot NoTest.Instance Then
-                Report(IReporter.ReportWindows.Control, aTheTest.Name & ": not supported by this device")
+                Report(IReporter.ReportWindows.LOG, aTheTest.Name & ": not supported by this device")
             End If
         End Function
 
@@ -272,7 +272,7 @@ Namespace TestControl
             Dim lReport As String = ""
             Dim lResult As Integer = aTheTest.RunTest(lReport)
             If Not String.IsNullOrEmpty(lReport) Then
-                Report(IReporter.ReportWindows.Control, String.Format(lReport, If(lResult = TestBase.c_host_Clean_Exit, "successful", "failed")))
+                Report(IReporter.ReportWindows.LOG, String.Format(lReport, If(lResult = TestBase.c_host_Clean_Exit, "successful", "failed")))
             End If
             If lResult = TestBase.c_host_Clean_Exit AndAlso aTheTest.ContinuousEnabled Then ContinuousTest = aTheTest
         End Sub
@@ -282,7 +282,7 @@ Namespace TestControl
             Return aTheTest.PerformContinuousTest() = TestBase.c_host_Clean_Exit
         End Function
 
-        Public Sub Report(Optional ByVal aWindow As IReporter.ReportWindows = IReporter.ReportWindows.Main, Optional ByVal aText As String = "") Implements IReporter.Report
+        Public Sub Report(Optional ByVal aWindow As IReporter.ReportWindows = IReporter.ReportWindows.RESULTS, Optional ByVal aText As String = "") Implements IReporter.Report
             If InvokeRequired Then
                 BeginInvoke(New Action(Of IReporter.ReportWindows, String)(AddressOf Report), aWindow, aText)
                 Return
@@ -310,9 +310,9 @@ Namespace TestControl
 
         Private Function Window(ByVal aWindow As IReporter.ReportWindows) As TextBox
             Select Case aWindow
-                Case IReporter.ReportWindows.Main
+                Case IReporter.ReportWindows.RESULTS
                     Return TextResults
-                Case IReporter.ReportWindows.Lower
+                Case IReporter.ReportWindows.TEST_SPECIFIC
                     Return TextSnapshot
                 Case Else
                     Return TextControl
@@ -340,7 +340,7 @@ Namespace TestControl
             Dim lParameter As TestParameter = CType(aRow.Tag, TestParameter)
             Dim lError As String = Nothing
             If Not lParameter.SetText(CStr(aRow.Cells(1).Value), lError) Then
-                Report(IReporter.ReportWindows.Control, lError)
+                Report(IReporter.ReportWindows.LOG, lError)
                 Return False
             End If
             mFilling = True
@@ -379,7 +379,7 @@ Namespace TestControl
         End Sub
 
         Private Sub Option1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Option1.CheckedChanged, Option2.CheckedChanged
-            mActiveWindow = If(Option1.Checked, IReporter.ReportWindows.Main, IReporter.ReportWindows.Lower)
+            mActiveWindow = If(Option1.Checked, IReporter.ReportWindows.RESULTS, IReporter.ReportWindows.TEST_SPECIFIC)
         End Sub
 
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)

@@ -85,7 +85,7 @@ Public Class ContinuousTestTests
         End Function
         Public Overrides Function PerformContinuousTest() As Integer
             Polls += 1
-            mReporter.Report(IReporter.ReportWindows.Rep1, "poll " & Polls)
+            mReporter.Report(IReporter.ReportWindows.TEST_SPECIFIC, "poll " & Polls)
             If Polls = DisableAt Then ContinuousEnabled = False
             Return If(Polls = FailAt, 0, c_host_Clean_Exit)
         End Function
