@@ -40,9 +40,9 @@ Public Class BleRadioRxTestEnhanced
         Parameters.Add(New TestParameter("Channel (0-39)", 0))
         Parameters.Add(New TestParameter("PHY", 1, , GetType(RxPhy)))
         Parameters.Add(New TestParameter("Mod. Index", 0, , GetType(ModIndex)))
-        ' UINT16 keeps the interval within 0 to 65535 s. Its value times 1000 (at most
+        ' Decimal16 keeps the interval within 0 to 65535 s. Its value times 1000 (at most
         ' 65,535,000 ms) fits in Integer, and 5 s gives a 5000 ms period.
-        Parameters.Add(New TestParameter("Report Int (s)", 0, TestParameter.eDataType.UINT16))
+        Parameters.Add(New TestParameter("Report Int (s)", 0, TestParameter.eDataType.Decimal16))
 
     End Sub
 

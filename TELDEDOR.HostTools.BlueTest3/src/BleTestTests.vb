@@ -119,9 +119,9 @@ Public Class BleRadioTxTestBasic
 
     Public Sub New()
         MyBase.New(TX_TEST_NAME)
-        Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.Decimal8))
-        Parameters.Add(New TestParameter("Length (0-255)", 37, TestParameter.eDataType.Decimal8))
-        Parameters.Add(New TestParameter("Bit pattern", 0, TestParameter.eDataType.Decimal8, GetType(BitPattern)))
+        Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter("Length (0-255)", 37, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter("Bit pattern", 0, TestParameter.eDataType.typeUInt8, GetType(BitPattern)))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -140,7 +140,7 @@ Public Class BleRadioRxTestBasic
 
     Public Sub New()
         MyBase.New(RX_TEST_NAME)
-        Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.Decimal8))
+        Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Report Int (s)", 0, TestParameter.eDataType.Decimal16))
         mRequiresHq = True
         ContinuousEnabled = True

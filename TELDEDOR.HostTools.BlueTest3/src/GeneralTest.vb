@@ -59,8 +59,8 @@ Public Class ReadPioTestBanked
     Inherits PioTestBanked
     Public Sub New()
         MyBase.New("Read PIO")
-        Parameters.Add(New TestParameter("Bank", 0, CType(5, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Map Mask (hex)", 0, CType(12, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Bank", 0, TestParameter.eDataType.Decimal16))
+        Parameters.Add(New TestParameter("Map Mask (hex)", 0, TestParameter.eDataType.Hex32))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim lRetVal As Integer
@@ -77,11 +77,11 @@ Public Class SetPioTestBanked
     Inherits PioTestBanked
     Public Sub New()
         MyBase.New("Set PIO")
-        Parameters.Add(New TestParameter("Bank", 0, CType(5, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Map Mask (hex)", 0, CType(12, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("PIO Mask (hex)", 0, CType(12, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Direction (hex)", 0, CType(12, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Values (hex)", 0, CType(12, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Bank", 0, TestParameter.eDataType.Decimal16))
+        Parameters.Add(New TestParameter("Map Mask (hex)", 0, TestParameter.eDataType.Hex32))
+        Parameters.Add(New TestParameter("PIO Mask (hex)", 0, TestParameter.eDataType.Hex32))
+        Parameters.Add(New TestParameter("Direction (hex)", 0, TestParameter.eDataType.Hex32))
+        Parameters.Add(New TestParameter("Values (hex)", 0, TestParameter.eDataType.Hex32))
     End Sub
     ''' <summary>
     ''' Read runs only after a successful write, so the report shows the direction and values now on
@@ -118,15 +118,15 @@ Public Class ReadAdcTest
         Dim defaultAdcNumber As Long = 0
         ' Only chip family 4 gets a non-zero default ADC number; every other family starts at 0.
         If TestEngine.ChipFamily = 4 Then
-            If TestEngine.ChipType = CType(43, XapHelper.ChipTypes) Then
+            If TestEngine.ChipType = XapHelper.ChipTypes.Jalapeno2 Then
                 defaultAdcNumber = 24
             Else
                 defaultAdcNumber = 9
             End If
         End If
-        Parameters.Add(New TestParameter("ADC number", defaultAdcNumber, CType(5, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Delay (ms)", 0, CType(5, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Extra flag", 0, CType(5, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("ADC number", defaultAdcNumber, TestParameter.eDataType.Decimal16))
+        Parameters.Add(New TestParameter("Delay (ms)", 0, TestParameter.eDataType.Decimal16))
+        Parameters.Add(New TestParameter("Extra flag", 0, TestParameter.eDataType.Decimal16))
     End Sub
     ''' <summary>
     ''' The report is empty, so the only output is the value or failure line written by PerformTest.
@@ -152,7 +152,7 @@ Public Class ReadCSenseTest
     Inherits Test
     Public Sub New()
         MyBase.New("Read Capacitive Sensor")
-        Parameters.Add(New TestParameter("Pad number", 0, CType(5, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Pad number", 0, TestParameter.eDataType.Decimal16))
     End Sub
     Protected Overrides Function GetReport() As String
         Return String.Empty
@@ -185,7 +185,7 @@ Public Class CheckLicenseTest
     Inherits Test
     Public Sub New()
         MyBase.New("Check License")
-        Parameters.Add(New TestParameter("Feature ID", 0, CType(5, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Feature ID", 0, TestParameter.eDataType.Decimal16))
     End Sub
     Protected Overrides Function GetReport() As String
         Return String.Empty
@@ -260,7 +260,7 @@ Public Class ProvokeFaultTest
     Private mFaultToProvoke As System.UInt16
     Public Sub New()
         MyBase.New("Provoke Fault")
-        Parameters.Add(New TestParameter("Fault (hex)", &H0, CType(9, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Fault (hex)", &H0, TestParameter.eDataType.Hexadecimal))
         mRequiresHq = True
     End Sub
     Protected Overrides Function GetReport() As String

@@ -220,7 +220,7 @@ Public Class RadTxEnhancedTest
     MyBase.New("TX ENHANCED")
     Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
     Parameters.Add(New TestParameter("Packet Type", EnhPacketType.DH1, TestParameter.eDataType.typeUInt8, GetType(EnhPacketType)))
-    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.typeUInt16))
+    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.Decimal16))
     Parameters.Add(New TestParameter("Payload", EnhPayloadBitPattern.PSEUDO_RANDOM_BS9, TestParameter.eDataType.typeUInt8, GetType(EnhPayloadBitPattern)))
     Parameters.Add(New TestParameter("Access code (hex)", 0L, TestParameter.eDataType.Hexadecimal))
     Parameters.Add(New TestParameter("TX type", SignalType.BURSTING, TestParameter.eDataType.typeUInt8, GetType(SignalType)))
@@ -486,7 +486,7 @@ Public Class RadRxEnhancedTest
     MyBase.New("RX ENHANCED")
     Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
     Parameters.Add(New TestParameter("Packet Type", EnhPacketType.DH1, TestParameter.eDataType.typeUInt8, GetType(EnhPacketType)))
-    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.typeUInt16))
+    Parameters.Add(New TestParameter("Payload length (bytes)", 27L, TestParameter.eDataType.Decimal16))
     Parameters.Add(New TestParameter("Payload", EnhPayloadBitPattern.PSEUDO_RANDOM_BS9, TestParameter.eDataType.typeUInt8, GetType(EnhPayloadBitPattern)))
     Parameters.Add(New TestParameter("Access code (hex)", 0L, TestParameter.eDataType.Hexadecimal))
     Parameters.Add(New TestParameter("RX type", SignalType.BURSTING, TestParameter.eDataType.typeUInt8, GetType(SignalType)))
@@ -640,11 +640,11 @@ Public Class RadLeTxBurstTest
   '=========================================================================
   Public Sub New()
     MyBase.New("LE TX BURST")
-    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", 39), 1, TestParameter.eDataType.Number))
-    Parameters.Add(New TestParameter("Packet length (bytes)", 255, TestParameter.eDataType.Word))
-    Parameters.Add(New TestParameter("Payload", 0, TestParameter.eDataType.Number, GetType(PayloadBitPattern)))
-    Parameters.Add(New TestParameter("Packet Type", 1, TestParameter.eDataType.Number, GetType(PacketType)))
-    Parameters.Add(New TestParameter(String.Format("Power (0-{0})", 11), 6, TestParameter.eDataType.Number))
+    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", 39), 1, TestParameter.eDataType.DT_Int))
+    Parameters.Add(New TestParameter("Packet length (bytes)", 255, TestParameter.eDataType.Decimal16))
+    Parameters.Add(New TestParameter("Payload", 0, TestParameter.eDataType.DT_Int, GetType(PayloadBitPattern)))
+    Parameters.Add(New TestParameter("Packet Type", 1, TestParameter.eDataType.DT_Int, GetType(PacketType)))
+    Parameters.Add(New TestParameter(String.Format("Power (0-{0})", 11), 6, TestParameter.eDataType.DT_Int))
 
   End Sub
 

@@ -131,7 +131,7 @@ Public Class RadTxContStartTest
         Parameters.Add(New TestParameter($"Power (0-{&HB})", 6L, TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Type", RadTxContStartTest.TransmitType.BREDR_1_PRBS9, TestParameter.eDataType.typeUInt8, GetType(RadTxContStartTest.TransmitType)))
         Parameters.Add(New TestParameter("Pattern bits (1-32)", 2L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter("Pattern (hex)", 1L, TestParameter.eDataType.typePatternVariable))
+        Parameters.Add(New TestParameter("Pattern (hex)", 1L, TestParameter.eDataType.Hex32))
     End Sub
 #End Region
 
@@ -255,7 +255,7 @@ Public Class RadTxPktStartTest
         Parameters.Add(New TestParameter(String.Format("Power (0-{0})", &HB), 6L, TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("BT Address", &H25B00FF01UL, TestParameter.eDataType.typeBdAddr))
         Parameters.Add(New TestParameter("Hop Channels", 0L, TestParameter.eDataType.typeUInt8, GetType(HopMode)))
-        Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.typeUInt16))
+        Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", &H7), 1L, TestParameter.eDataType.typeUInt8))
     End Sub
 
@@ -347,11 +347,11 @@ Public Class RadRxPktStartTest
         Parameters.Add(New TestParameter("Packet Type", 15L, TestParameter.eDataType.typeUInt8, GetType(PacketType)))
         Parameters.Add(New TestParameter("BT Address", &H25B00FF01UL, TestParameter.eDataType.typeBdAddr))
         Parameters.Add(New TestParameter("Hop Channels", 0L, TestParameter.eDataType.typeUInt8, GetType(HopMode)))
-        Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.typeUInt16))
+        Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", &H7), 1L, TestParameter.eDataType.typeUInt8))
         ' A count of 0 means no limit, because PerformContinuousTest stops only when the limit is
         ' above 0.
-        Parameters.Add(New TestParameter("Packet count", 0L, TestParameter.eDataType.typeUInt16))
+        Parameters.Add(New TestParameter("Packet count", 0L, TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter("Report interval (s)", 1L, TestParameter.eDataType.typeUInt8))
     End Sub
 
@@ -509,11 +509,11 @@ Public Class RadQhsStartTest
         ' The default is LE channel 19, which is outside the three channels that
         ' WarnIfQhsNotApplicable flags.
         Parameters.Add(New TestParameter($"Channel (0-{&H27})", CLng(DEFAULT_LE_CHANNEL), TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter($"Payload len (0-{MAX_PAYLOAD_LEN})", CLng(MAX_PAYLOAD_LEN), TestParameter.eDataType.typeUInt16))
+        Parameters.Add(New TestParameter($"Payload len (0-{MAX_PAYLOAD_LEN})", CLng(MAX_PAYLOAD_LEN), TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter("Payload", 0L, TestParameter.eDataType.typeUInt8, GetType(BleRadioTest.BitPattern)))
         Parameters.Add(New TestParameter("PHY rate", PhyRate.QHS2P, TestParameter.eDataType.typeUInt8, GetType(PhyRate)))
         Parameters.Add(New TestParameter($"TX power (0-{&HB})", 6L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter("TX packet limit", 0L, TestParameter.eDataType.typeUInt16))
+        Parameters.Add(New TestParameter("TX packet limit", 0L, TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter("Report interval (s)", 1L, TestParameter.eDataType.typeUInt8))
 
     End Sub

@@ -26,8 +26,8 @@ Public MustInherit Class RadioTest
     Protected Function GetPowerControlMode() As PowerControlMode
         Dim Mode As PowerControlMode
         Mode = PowerControlMode.LEGACY
-        If TestEngine.ChipType = CType(48, XapHelper.ChipTypes) OrElse
-           TestEngine.ChipType = CType(49, XapHelper.ChipTypes) Then
+        If TestEngine.ChipType = XapHelper.ChipTypes.Atlas48 OrElse
+           TestEngine.ChipType = XapHelper.ChipTypes.Atlas49 Then
             Mode = PowerControlMode.ATTEN_MAG_EXP
         End If
 
@@ -60,7 +60,7 @@ Public MustInherit Class RadioTest
     Protected Function Power1(aParamIndex As Integer) As UInt16
         Dim power As UInt16 = 0
         If Not Parameters(aParamIndex) Is Nothing AndAlso
-           Parameters(aParamIndex).Type = CType(8, TestParameter.eDataType) Then
+           Parameters(aParamIndex).Type = TestParameter.eDataType.NumberList Then
             Dim exp As Long
             Dim pa As Long
 
@@ -81,7 +81,7 @@ Public MustInherit Class RadioTest
     Protected Function Power2(aParamIndex As Integer) As UInt16
         Dim power As UInt16 = 0
         If Not Parameters(aParamIndex) Is Nothing AndAlso
-           Parameters(aParamIndex).Type = CType(8, TestParameter.eDataType) Then
+           Parameters(aParamIndex).Type = TestParameter.eDataType.NumberList Then
             Dim lna As Long
             Dim mag As Long
             Dim atn As Long
@@ -214,10 +214,10 @@ Public Class Ber1Test
     Inherits BerTest
     Public Sub New()
         MyBase.New("BIT ERR1")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("hi-side", False))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.Decimal))
     End Sub
     ''' <summary>
     ''' Parameter indices follow the constructor order; reordering the parameters changes what is
@@ -239,10 +239,10 @@ Public Class Ber2Test
     Inherits BerTest
     Public Sub New()
         MyBase.New("BIT ERR2")
-        Parameters.Add(New TestParameter("Country Code", 0, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Country Code", 0, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("hi-side", False))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.Decimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -260,9 +260,9 @@ Public Class BerLoopBackTest
     Inherits BerTest
     Public Sub New()
         MyBase.New("BER LOOP BACK")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         AddPowerParamsPktTx()
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.Decimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -285,7 +285,7 @@ Public Class CfgBerTest
     Inherits RadioTest
     Public Sub New()
         MyBase.New("CFG BIT ERR")
-        Parameters.Add(New TestParameter("Sample Size", 1600000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Sample Size", 1600000, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("Reset", False))
     End Sub
     Public Overrides Function PerformTest() As Integer
@@ -301,9 +301,9 @@ Public Class CfgFreqTest
     Inherits RadioTest
     Public Sub New()
         MyBase.New("CFG FREQ")
-        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Loopback (us)", 1875, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Report Int (s)", 1, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("Loopback (us)", 1875, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("Report Int (s)", 1, TestParameter.eDataType.Decimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -319,11 +319,11 @@ Public Class CfgFreqMsTest
     Inherits RadioTest
     Public Sub New()
         MyBase.New("CFG FREQ MS")
-        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Loopback (us)", 1875, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("Loopback (us)", 1875, TestParameter.eDataType.Decimal))
         ' Same call shape as CfgFreqTest but in milliseconds. As a UInt16 the report interval tops
         ' out at 65535 ms.
-        Parameters.Add(New TestParameter("Report Int (ms)", 1000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Report Int (ms)", 1000, TestParameter.eDataType.Decimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -341,11 +341,11 @@ Public Class CfgHoppingSeqTest
         MyBase.New("CFG HOPPING SEQ")
         ' One bit per channel across five words in fixed order. There are 79 channels, so the last
         ' word covers 15 bits and defaults to 0x7FFF.
-        Parameters.Add(New TestParameter("Channels 15-0", CType(&HFFFF, System.Int64), CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 31-16", CType(&HFFFF, System.Int64), CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 47-32", CType(&HFFFF, System.Int64), CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 63-48", CType(&HFFFF, System.Int64), CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 78-64", CType(&H7FFF, System.Int64), CType(2, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Channels 15-0", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 31-16", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 47-32", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 63-48", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 78-64", CType(&H7FFF, System.Int64), TestParameter.eDataType.HEX))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -360,7 +360,7 @@ Public Class CfgIqTrimTest
     Public Sub New()
         MyBase.New("CFG IQ TRIM")
         ' The default is the decimal literal 329, that is 0x149.
-        Parameters.Add(New TestParameter("IQ Trim (hex)", 329, CType(9, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("IQ Trim (hex)", 329, TestParameter.eDataType.Hexadecimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
@@ -374,7 +374,7 @@ Public Class CfgLoLvlTest
     Inherits RadioTest
     Public Sub New()
         MyBase.New("CFG LO LVL")
-        Parameters.Add(New TestParameter("LO level (0-15)", 13, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("LO level (0-15)", 13, TestParameter.eDataType.Decimal))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer

@@ -4,8 +4,8 @@ Public Class SetPioTest16
     Inherits PioTest16
     Public Sub New()
         MyBase.New("Set PIO")
-        Parameters.Add(New TestParameter("Mask (hex)", &HFFFF, CType(11, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Values (hex)", &H0, CType(11, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Mask (hex)", &HFFFF, TestParameter.eDataType.DT_hex16))
+        Parameters.Add(New TestParameter("Values (hex)", &H0, TestParameter.eDataType.DT_hex16))
     End Sub
     ''' <summary>
     ''' Read back only after a successful write, so the report shows the applied state; the name

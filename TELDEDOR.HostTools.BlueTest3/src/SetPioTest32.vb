@@ -4,8 +4,8 @@ Public Class SetPioTest32
     Inherits PioTest32
     Public Sub New()
         MyBase.New("Set PIO")
-        Parameters.Add(New TestParameter("Mask (hex)", &HFFFFFFFFL, CType(12, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Values (hex)", &H0, CType(12, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Mask (hex)", &HFFFFFFFFL, TestParameter.eDataType.Hex32))
+        Parameters.Add(New TestParameter("Values (hex)", &H0, TestParameter.eDataType.Hex32))
     End Sub
     ''' <summary>
     ''' Read back only after a successful write, so the report shows the applied state.

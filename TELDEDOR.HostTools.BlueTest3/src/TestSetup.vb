@@ -15,7 +15,7 @@ Public Class GetFreqOffsetTest
         MyBase.New("Get Freq. Offset")
 
         'Frequency of the dut
-        Parameters.Add(New TestParameter("Nominal Freq. (MHz)", 2441, TestParameter.eDataType.DT_UInt))
+        Parameters.Add(New TestParameter("Nominal Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
 
         'Check for RSSI support
         Dim lRssDbm As Double
@@ -88,7 +88,7 @@ Public Class SetHcFreqTrimsTest
         MyBase.New("Set Freq. Trims")
 
         'Load Cap
-        Parameters.Add(New TestParameter(String.Format("Load Cap. (0...{0})", MAX_LOAD_CAP_VALUE), &H10, TestParameter.eDataType.DT_UInt))
+        Parameters.Add(New TestParameter(String.Format("Load Cap. (0...{0})", MAX_LOAD_CAP_VALUE), &H10, TestParameter.eDataType.Decimal))
 
         'Freq. trim
         Parameters.Add(New TestParameter(String.Format("Freq. Trim ({0}...{1})", MIN_TRIM_VALUE, MAX_TRIM_VALUE), 0, TestParameter.eDataType.DT_Short))

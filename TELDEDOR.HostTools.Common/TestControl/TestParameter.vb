@@ -7,29 +7,22 @@ Namespace TestControl
     Public Class TestParameter
 
         ''' <summary>
-        ''' How the value is written and which range it takes. Names with one value are aliases.
+        ''' How the value is written and which range it takes.
         ''' </summary>
         Public Enum eDataType
             Bool = 0
-            Decimal8 = 1            ' 0..255
-            typeUInt8 = 1
+            typeUInt8 = 1           ' 0..255
             HEX = 2                 ' hex 0..FFFF
             DT_Short = 3            ' -32768..32767
             [Decimal] = 4           ' 0..4294967295
-            DT_UInt = 4
             Decimal16 = 5           ' 0..65535
-            Word = 5
-            UINT16 = 5
-            typeUInt16 = 5
             DT_Int = 6              ' Int32
-            Number = 6
             DT_Double = 7
             NumberList = 8          ' comma list of Long
             Hexadecimal = 9         ' hex 0..FFFFFFFF
             DT_hex8 = 10
             DT_hex16 = 11
             Hex32 = 12
-            typePatternVariable = 12
             HexadecimalSigned = 13  ' hex -8000..7FFF
             typeBdAddr = 14         ' 12 hex digits
             Enumeration = 15        ' a name of the enum Type or an entry of the value list
@@ -37,7 +30,7 @@ Namespace TestControl
 
         ' Per type: minimum, maximum, hex digits shown (-1: decimal, 0: hex unpadded).
         Private Shared ReadOnly mRanges As New Dictionary(Of eDataType, Long()) From {
-            {eDataType.Decimal8, {0, Byte.MaxValue, -1}}, {eDataType.HEX, {0, UShort.MaxValue, 4}},
+            {eDataType.typeUInt8, {0, Byte.MaxValue, -1}}, {eDataType.HEX, {0, UShort.MaxValue, 4}},
             {eDataType.DT_Short, {Short.MinValue, Short.MaxValue, -1}}, {eDataType.Decimal, {0, UInteger.MaxValue, -1}},
             {eDataType.Decimal16, {0, UShort.MaxValue, -1}}, {eDataType.DT_Int, {Integer.MinValue, Integer.MaxValue, -1}},
             {eDataType.Hexadecimal, {0, UInteger.MaxValue, 0}}, {eDataType.DT_hex8, {0, Byte.MaxValue, 2}},

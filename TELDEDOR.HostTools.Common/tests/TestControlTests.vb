@@ -9,8 +9,8 @@ Public Class TestParameterTests
 
     ' aDisplay Nothing: the text is refused and the value stays 7.
     <Theory>
-    <InlineData(TestParameter.eDataType.Decimal8, "255", "255", 255L)>
-    <InlineData(TestParameter.eDataType.Decimal8, "256", Nothing, 0L)>
+    <InlineData(TestParameter.eDataType.typeUInt8, "255", "255", 255L)>
+    <InlineData(TestParameter.eDataType.typeUInt8, "256", Nothing, 0L)>
     <InlineData(TestParameter.eDataType.Decimal, "12a", Nothing, 0L)>
     <InlineData(TestParameter.eDataType.DT_Short, "-16", "-16", -16L)>
     <InlineData(TestParameter.eDataType.DT_hex8, "0xfe", "FE", 254L)>
@@ -53,7 +53,7 @@ Public Class TestParameterTests
         Assert.Equal(2441.25, lDouble.ValueDouble)
 
         Dim lPower As New TestParameter("Power", New Long() {255, 50})
-        Assert.Equal(CType(8, TestParameter.eDataType), lPower.Type)
+        Assert.Equal(TestParameter.eDataType.NumberList, lPower.Type)
         Assert.True(lPower.SetText("2, -3", lError))
         Assert.Equal({"2", "-3"}, lPower.DisplayForm())
         Assert.Equal(-3L, lPower.ValueArray(1))
