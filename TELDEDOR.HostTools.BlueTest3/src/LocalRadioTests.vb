@@ -149,11 +149,11 @@ Public Class RadTxEnhancedTest
     If lResult = 1 Then
       ' LE has 40 channels (0-39) and BR/EDR has 79 (0-78). The LE case must be tested first
       ' because any channel that passes it also passes the BR/EDR limit.
-      If lIsLe AndAlso lChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
+      If lIsLe AndAlso lChannel > MAX_LE_CHANNEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", MAX_LE_CHANNEL))
         lResult = 0
-      ElseIf lChannel > 78 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
+      ElseIf lChannel > MAX_BREDR_CHANNEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", MAX_BREDR_CHANNEL))
         lResult = 0
       ElseIf Not ValidatePktPayloadLen(Parameters.Item(1).DisplayForm(0), lTxLength, lPayloadLength) Then
         lResult = 0
@@ -163,11 +163,11 @@ Public Class RadTxEnhancedTest
       ElseIf lNumEdgeChannels > MAX_EDGE_CHANNELS Then
         mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
         lResult = 0
-      ElseIf lLTAddress > 7 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", 7))
+      ElseIf lLTAddress > MAX_LTADDR Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", MAX_LTADDR))
         lResult = 0
-      ElseIf lPowerIndexBr > 11 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", 11))
+      ElseIf lPowerIndexBr > MAX_POWER_LEVEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", MAX_POWER_LEVEL))
         lResult = 0
       End If
     End If
@@ -294,11 +294,11 @@ Public Class RadRxEnhancedTest
     Dim lIsLe As Boolean = lRxLength >= &H40
 
     If lResult = 1 Then
-      If lIsLe AndAlso mChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", 39))
+      If lIsLe AndAlso mChannel > MAX_LE_CHANNEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for LE/QHS TX", MAX_LE_CHANNEL))
         lResult = 0
-      ElseIf mChannel > 78 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", 78))
+      ElseIf mChannel > MAX_BREDR_CHANNEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0} for BR/EDR TX", MAX_BREDR_CHANNEL))
         lResult = 0
       ElseIf Not ValidatePktPayloadLen(Parameters.Item(1).DisplayForm(0), lRxLength, mPayloadBytes) Then
         lResult = 0
@@ -308,8 +308,8 @@ Public Class RadRxEnhancedTest
       ElseIf mNumEdgeChannels > MAX_EDGE_CHANNELS Then
         mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Edge channels to remove must be <= {0}", MAX_EDGE_CHANNELS))
         lResult = 0
-      ElseIf lLTAddress > 7 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", 7))
+      ElseIf lLTAddress > MAX_LTADDR Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: LT Address must be <= {0}", MAX_LTADDR))
         lResult = 0
       ElseIf lRxSwGain > MAX_RX_SW_GAIN Then
         mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: RX SW Gain must be <= {0}", MAX_RX_SW_GAIN))
@@ -601,17 +601,17 @@ Public Class RadLeTxBurstTest
     If lResult = 1 Then
       ' LE has 40 channels (0-39); power indices run from 0 to 11. Both limits match the ranges
       ' shown in the parameter labels.
-      If lChannel > 39 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0}", 39))
+      If lChannel > MAX_LE_CHANNEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel must be <= {0}", MAX_LE_CHANNEL))
         lResult = 0
-      ElseIf lPower > 11 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", 11))
+      ElseIf lPower > MAX_POWER_LEVEL Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Power must be <= {0}", MAX_POWER_LEVEL))
         lResult = 0
-      ElseIf lPacketType >= PacketType.QHS_P2 AndAlso lPayloadLength > 1023 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for QHS packets must be <= {0}", 1023))
+      ElseIf lPacketType >= PacketType.QHS_P2 AndAlso lPayloadLength > MAX_QHS_PAYLOAD_LEN Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for QHS packets must be <= {0}", MAX_QHS_PAYLOAD_LEN))
         lResult = 0
-      ElseIf lPacketType < PacketType.QHS_P2 AndAlso lPayloadLength > 255 Then
-        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for LE packets must be <= {0}", 255))
+      ElseIf lPacketType < PacketType.QHS_P2 AndAlso lPayloadLength > MAX_LE_PAYLOAD_LEN Then
+        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Payload length for LE packets must be <= {0}", MAX_LE_PAYLOAD_LEN))
         lResult = 0
       End If
 
@@ -640,11 +640,11 @@ Public Class RadLeTxBurstTest
   '=========================================================================
   Public Sub New()
     MyBase.New("LE TX BURST")
-    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", 39), 1, TestParameter.eDataType.DT_Int))
+    Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_LE_CHANNEL), 1, TestParameter.eDataType.DT_Int))
     Parameters.Add(New TestParameter("Packet length (bytes)", 255, TestParameter.eDataType.Decimal16))
     Parameters.Add(New TestParameter("Payload", 0, TestParameter.eDataType.DT_Int, GetType(PayloadBitPattern)))
     Parameters.Add(New TestParameter("Packet Type", 1, TestParameter.eDataType.DT_Int, GetType(PacketType)))
-    Parameters.Add(New TestParameter(String.Format("Power (0-{0})", 11), 6, TestParameter.eDataType.DT_Int))
+    Parameters.Add(New TestParameter(String.Format("Power (0-{0})", MAX_POWER_LEVEL), CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.DT_Int))
 
   End Sub
 

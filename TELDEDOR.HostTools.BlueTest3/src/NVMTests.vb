@@ -26,22 +26,22 @@ Public Class RadPowerTableGetTest
         Dim lResult As Integer
 
         ' Read the number of power levels
-        lResult = teNvmTagRead(TestEngine.TestEngineHandle, 1540, lNumBytes, lOutput, lLength)
+        lResult = teNvmTagRead(TestEngine.TestEngineHandle, NVM_TAG_ID_TX_POWER_CTRL_NUM_TX_POWER_TABLE_ENTRY, lNumBytes, lOutput, lLength)
 
         ' 1 is the success code from the test engine; any other value skips the table read
         ' below.
         If lResult = 1 Then
             'Check to see whether length of returned parameter is correct
             If lLength <> lNumBytes Then
-                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected {1}, got {2}", 1540, lNumBytes, lLength))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected {1}, got {2}", NVM_TAG_ID_TX_POWER_CTRL_NUM_TX_POWER_TABLE_ENTRY, lNumBytes, lLength))
                 lResult = 0
             Else
                 ' The tag holds a single byte, which is the number of active levels.
                 lNumLevels = lOutput(0)
 
                 ' 12 levels is the most a 240-byte table can hold at 20 bytes per entry.
-                If lNumLevels > 12 Then
-                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Number of active power levels ({0}) exceeds max ({1})", lNumLevels, 12))
+                If lNumLevels > MAX_POWER_TABLE_ENTRIES Then
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Number of active power levels ({0}) exceeds max ({1})", lNumLevels, MAX_POWER_TABLE_ENTRIES))
                     lResult = 0
                 Else
                     ' Stays empty for zero levels, so the count line then has no entry range.
@@ -67,12 +67,12 @@ Public Class RadPowerTableGetTest
             lNumBytes = &HF0 ' 240 power table bytes
 
             ' lOutput is reused here; the count byte read above is overwritten.
-            lResult = teNvmTagRead(TestEngine.TestEngineHandle, 1539, lNumBytes, lOutput, lLength)
+            lResult = teNvmTagRead(TestEngine.TestEngineHandle, NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE, lNumBytes, lOutput, lLength)
 
             If lResult = 1 Then
                 'Check to see whether length of returned parameter is correct
-                If lLength = 0 Or lLength Mod 20 <> 0 Then
-                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
+                If lLength = 0 Or lLength Mod POWER_TABLE_ENTRY_BYTES <> 0 Then
+                    mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE, POWER_TABLE_ENTRY_BYTES, lLength))
                     lResult = 0
                 Else
                     mReporter.Report(IReporter.ReportWindows.LOG, String.Format("Adjustable power settings:    Atten  Mag    Exp"))
@@ -81,14 +81,14 @@ Public Class RadPowerTableGetTest
 
                     ' The length is a Byte and a multiple of 20, so the division is exact and
                     ' the top value is at most 11, e.g. 240 bytes gives entries 0 To 11.
-                    For lMode As Byte = 0 To CByte(lLength / 20 - 1)
-                        Dim lEntry As Integer = lMode * 20 ' 20 bytes per power table entry set
+                    For lMode As Byte = 0 To CByte(lLength / POWER_TABLE_ENTRY_BYTES - 1)
+                        Dim lEntry As Integer = lMode * POWER_TABLE_ENTRY_BYTES ' 20 bytes per power table entry set
 
                         For lDataIndex As Integer = 0 To 3
                             ' Each entry has four 5-byte subsets, and only the first three
                             ' bytes of each are shown, e.g. entry 2, subset 3 starts at 40 +
                             ' 15 = 55.
-                            Dim lByteIndex As Integer = lEntry + lDataIndex * 5 ' 5 bytes per data subset
+                            Dim lByteIndex As Integer = lEntry + lDataIndex * NUM_SUBSET_ELEMENTS ' 5 bytes per data subset
 
                             Dim lText As String = String.Format("{0,6}: 0x{1:X2}   0x{2:X2}   0x{3:X2}", CType(lDataIndex, PowerTableEntrySubset), lOutput(lByteIndex), lOutput(lByteIndex + 1), lOutput(lByteIndex + 2))
 
@@ -206,17 +206,17 @@ Public Class RadPowerTableSetTest
             Dim lLength As Byte
 
             ' Read the power table NVM value
-            lResult = teNvmTagRead(TestEngine.TestEngineHandle, 1539, lNumBytes, lData, lLength)
+            lResult = teNvmTagRead(TestEngine.TestEngineHandle, NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE, lNumBytes, lData, lLength)
 
             If lResult <> 1 Then
-                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read failed for tag ID {0}", 1539))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read failed for tag ID {0}", NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE))
                 'Check to see whether length of returned parameter is correct
-            ElseIf lLength = 0 Or lLength Mod 20 <> 0 Then
-                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", 1539, 20, lLength))
+            ElseIf lLength = 0 Or lLength Mod POWER_TABLE_ENTRY_BYTES <> 0 Then
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM read data length error for tag ID {0}. Expected non-zero multiple of {1}, got {2}", NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE, POWER_TABLE_ENTRY_BYTES, lLength))
                 lResult = 0
             Else
                 ' e.g. a 160-byte table gives 8 levels, valid entries 0-7.
-                Dim lNumLevels As Byte = CByte(lLength / 20)
+                Dim lNumLevels As Byte = CByte(lLength / POWER_TABLE_ENTRY_BYTES)
 
                 ' Byte minus an Integer literal is an Integer, and lNumLevels is at least 1
                 ' here, so this cannot underflow.
@@ -225,7 +225,7 @@ Public Class RadPowerTableSetTest
                     lResult = 0
                 Else
                     ' Update the relevant value in the data array
-                    Dim lDataIndex As Integer = 20 * lEntryIndex + 5 * lSubsetIndex ' 20 bytes per set of params x lEntryIndex sets + 5 bytes per data subset x lSubsetIndex subset
+                    Dim lDataIndex As Integer = POWER_TABLE_ENTRY_BYTES * lEntryIndex + NUM_SUBSET_ELEMENTS * lSubsetIndex ' 20 bytes per set of params x lEntryIndex sets + 5 bytes per data subset x lSubsetIndex subset
 
                     ' e.g. entry 6, subset 2 gives 120 + 10 = 130; bytes 130-133 change and
                     ' the fifth byte of the subset keeps its read value.
@@ -238,10 +238,10 @@ Public Class RadPowerTableSetTest
                     lNumBytes = lLength
                     ' Writes back the same length that was read, so the table size is kept and
                     ' other entries keep their values.
-                    lResult = teNvmTagWrite(TestEngine.TestEngineHandle, 1539, lNumBytes, lData)
+                    lResult = teNvmTagWrite(TestEngine.TestEngineHandle, NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE, lNumBytes, lData)
 
                     If lResult <> 1 Then
-                        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM write failed for tag ID {0}", 1539))
+                        mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: NVM write failed for tag ID {0}", NVM_TAG_ID_TX_POWER_CTRL_TX_POWER_TABLE))
                     End If
                 End If
             End If

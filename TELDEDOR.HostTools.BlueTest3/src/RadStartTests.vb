@@ -43,7 +43,7 @@ Public Class RadRxContStartTest
         Parameters.Add(New TestParameter("Tech. Type", RadRxContStartTest.TechType.BREDR, TestParameter.eDataType.typeUInt8, GetType(RadRxContStartTest.TechType)))
         ' The default of 39 is valid for both LE and BR/EDR, so either tech type can start without
         ' editing the channel.
-        Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("SW Gain", SwGain.NORMAL, TestParameter.eDataType.typeUInt8, GetType(SwGain)))
         Parameters.Add(New TestParameter("LE PHY", LePhy.LE_1M, TestParameter.eDataType.typeUInt8, GetType(LePhy)))
         Parameters.Add(New TestParameter("Num. Samples", 10L, TestParameter.eDataType.typeUInt8))
@@ -70,11 +70,11 @@ Public Class RadRxContStartTest
         If Status = 1 Then
             ' LE channels run 0-39 and BR/EDR channels 0-78. The LE check comes first, so an LE
             ' channel that passes it also passes the BR/EDR limit.
-            If (mTechType = RadRxContStartTest.TechType.LE) AndAlso (mChannel > &H27) Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27} for LE RX")
+            If (mTechType = RadRxContStartTest.TechType.LE) AndAlso (mChannel > MAX_LE_CHANNEL) Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {MAX_LE_CHANNEL} for LE RX")
                 Status = 0
-            ElseIf mChannel > &H4E Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H4E} for BR/EDR RX")
+            ElseIf mChannel > MAX_BREDR_CHANNEL Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {MAX_BREDR_CHANNEL} for BR/EDR RX")
                 Status = 0
             End If
         End If
@@ -127,8 +127,8 @@ Public Class RadTxContStartTest
     Public Sub New()
         MyBase.New("CONTINUOUS TX")
 
-        Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter($"Power (0-{&HB})", 6L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter($"Power (0-{MAX_POWER_LEVEL})", CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Type", RadTxContStartTest.TransmitType.BREDR_1_PRBS9, TestParameter.eDataType.typeUInt8, GetType(RadTxContStartTest.TransmitType)))
         Parameters.Add(New TestParameter("Pattern bits (1-32)", 2L, TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Pattern (hex)", 1L, TestParameter.eDataType.Hex32))
@@ -196,14 +196,14 @@ Public Class RadTxContStartTest
         ' channel limit and the BR/EDR frequency report.
         LeTx = (Type >= RadTxContStartTest.TransmitType.LE_CW) AndAlso (Type <= RadTxContStartTest.TransmitType.LE2M_PATTERN)
         If Status = 1 Then
-            If (LeTx) AndAlso (Channel > &H27) Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27} for LE TX")
+            If (LeTx) AndAlso (Channel > MAX_LE_CHANNEL) Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {MAX_LE_CHANNEL} for LE TX")
                 Status = 0
-            ElseIf (Channel > &H4E) Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H4E} for BR/EDR/QHS TX")
+            ElseIf (Channel > MAX_BREDR_CHANNEL) Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {MAX_BREDR_CHANNEL} for BR/EDR/QHS TX")
                 Status = 0
-            ElseIf Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {&HB}")
+            ElseIf Power > MAX_POWER_LEVEL Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {MAX_POWER_LEVEL}")
                 Status = 0
             ElseIf (PatternBits < 1) OrElse (PatternBits > &H20) Then
                 mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Packet length must be 1 - 32")
@@ -245,18 +245,18 @@ Public Class RadTxPktStartTest
     Public Sub New()
         MyBase.New("PACKET TX")
 
-        Parameters.Add(New TestParameter(String.Format("Channel 1 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 2 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 3 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 4 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 5 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 1 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 2 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 3 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 4 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 5 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Payload", 4L, TestParameter.eDataType.typeUInt8, GetType(PayloadBitPattern)))
         Parameters.Add(New TestParameter("Packet Type", 15L, TestParameter.eDataType.typeUInt8, GetType(PacketType)))
-        Parameters.Add(New TestParameter(String.Format("Power (0-{0})", &HB), 6L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Power (0-{0})", MAX_POWER_LEVEL), CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("BT Address", &H25B00FF01UL, TestParameter.eDataType.typeBdAddr))
         Parameters.Add(New TestParameter("Hop Channels", 0L, TestParameter.eDataType.typeUInt8, GetType(HopMode)))
         Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.Decimal16))
-        Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", &H7), 1L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", MAX_LTADDR), CLng(DEFAULT_LTADDR), TestParameter.eDataType.typeUInt8))
     End Sub
 
     '*****************************************************************************************************************************************************************'
@@ -295,13 +295,13 @@ Public Class RadTxPktStartTest
         End If
 
         If Status = 1 Then
-            If Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {&HB}")
+            If Power > MAX_POWER_LEVEL Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Power must be <= {MAX_POWER_LEVEL}")
                 Status = 0
             ElseIf Not ValidatePktPayloadLen(Parameters(6).DisplayForm()(0), PktType, PayloadLen) Then
                 Status = 0
-            ElseIf LtAddress > &H7 Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {&H7}")
+            ElseIf LtAddress > MAX_LTADDR Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {MAX_LTADDR}")
                 Status = 0
             End If
         End If
@@ -338,17 +338,17 @@ Public Class RadRxPktStartTest
         MyBase.New("PACKET RX")
 
         ContinuousEnabled = True
-        Parameters.Add(New TestParameter(String.Format("Channel 1 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 2 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 3 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 4 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
-        Parameters.Add(New TestParameter(String.Format("Channel 5 (0-{0})", &H4E), 39L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 1 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 2 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 3 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 4 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("Channel 5 (0-{0})", MAX_BREDR_CHANNEL), CLng(DEFAULT_BREDR_CHANNEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("Payload", 4L, TestParameter.eDataType.typeUInt8, GetType(PayloadBitPattern)))
         Parameters.Add(New TestParameter("Packet Type", 15L, TestParameter.eDataType.typeUInt8, GetType(PacketType)))
         Parameters.Add(New TestParameter("BT Address", &H25B00FF01UL, TestParameter.eDataType.typeBdAddr))
         Parameters.Add(New TestParameter("Hop Channels", 0L, TestParameter.eDataType.typeUInt8, GetType(HopMode)))
         Parameters.Add(New TestParameter("Packet length (bytes)", 339L, TestParameter.eDataType.Decimal16))
-        Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", &H7), 1L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter(String.Format("LT Address (0-{0})", MAX_LTADDR), CLng(DEFAULT_LTADDR), TestParameter.eDataType.typeUInt8))
         ' A count of 0 means no limit, because PerformContinuousTest stops only when the limit is
         ' above 0.
         Parameters.Add(New TestParameter("Packet count", 0L, TestParameter.eDataType.Decimal16))
@@ -390,8 +390,8 @@ Public Class RadRxPktStartTest
         If Status = 1 Then
             If Not ValidatePktPayloadLen(Parameters(6).DisplayForm()(0), PktType, PayloadLen) Then
                 Status = 0
-            ElseIf LtAddress > &H7 Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {&H7}")
+            ElseIf LtAddress > MAX_LTADDR Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: LT Address must be <= {MAX_LTADDR}")
                 Status = 0
             End If
         End If
@@ -508,11 +508,11 @@ Public Class RadQhsStartTest
         Parameters.Add(New TestParameter("Test mode", TestMode.TX, TestParameter.eDataType.typeUInt8, GetType(TestMode)))
         ' The default is LE channel 19, which is outside the three channels that
         ' WarnIfQhsNotApplicable flags.
-        Parameters.Add(New TestParameter($"Channel (0-{&H27})", CLng(DEFAULT_LE_CHANNEL), TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter($"Channel (0-{MAX_LE_CHANNEL})", CLng(DEFAULT_LE_CHANNEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter($"Payload len (0-{MAX_PAYLOAD_LEN})", CLng(MAX_PAYLOAD_LEN), TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter("Payload", 0L, TestParameter.eDataType.typeUInt8, GetType(BleRadioTest.BitPattern)))
         Parameters.Add(New TestParameter("PHY rate", PhyRate.QHS2P, TestParameter.eDataType.typeUInt8, GetType(PhyRate)))
-        Parameters.Add(New TestParameter($"TX power (0-{&HB})", 6L, TestParameter.eDataType.typeUInt8))
+        Parameters.Add(New TestParameter($"TX power (0-{MAX_POWER_LEVEL})", CLng(DEFAULT_POWER_LEVEL), TestParameter.eDataType.typeUInt8))
         Parameters.Add(New TestParameter("TX packet limit", 0L, TestParameter.eDataType.Decimal16))
         Parameters.Add(New TestParameter("Report interval (s)", 1L, TestParameter.eDataType.typeUInt8))
 
@@ -556,14 +556,14 @@ Public Class RadQhsStartTest
 
         If Status = 1 Then
             ' Every QHS mode, TX or RX, is limited to LE channels 0-39.
-            If mChannels(0) > &H27 Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {&H27}")
+            If mChannels(0) > MAX_LE_CHANNEL Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Channel must be <= {MAX_LE_CHANNEL}")
                 Status = 0
             ElseIf PayloadLen > MAX_PAYLOAD_LEN Then
                 mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: Payload length must be <= {MAX_PAYLOAD_LEN}")
                 Status = 0
-            ElseIf Power > &HB Then
-                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: TX power must be <= {&HB}")
+            ElseIf Power > MAX_POWER_LEVEL Then
+                mReporter.Report(IReporter.ReportWindows.LOG, $"ERROR: TX power must be <= {MAX_POWER_LEVEL}")
                 Status = 0
             End If
         End If

@@ -230,7 +230,7 @@ Public Class LoopBackTest
 
     Public Sub New()
         MyBase.New("LOOP BACK")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         AddPowerParamsPktTx()
     End Sub
 
@@ -323,7 +323,7 @@ Public Class TxStartTest
 
     Public Sub New()
         MyBase.New("TXSTART")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         ' The shape of parameter 1 depends on the power control mode: a single value in
         ' ATTEN_MAG_EXP, otherwise a pair. PerformTest reads the mode again and must see the same
         ' mode as here.
@@ -389,7 +389,7 @@ Public Class RxData1Test
 
     Public Sub New()
         MyBase.New("RXDATA1")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("hi-side", False))
         Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.Decimal))
     End Sub
@@ -420,7 +420,7 @@ Public MustInherit Class RxStartTest
 
     Public Sub New(aName As String)
         MyBase.New(aName)
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("hi-side", False))
         Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.Decimal))
         Parameters.Add(New TestParameter("RX Mix Attn", 0, TestParameter.eDataType.Decimal))
@@ -506,7 +506,7 @@ Public Class TxData1Test
 
     Public Sub New()
         MyBase.New("TXDATA1")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         AddPowerParamsPktTx()
     End Sub
 
@@ -536,7 +536,7 @@ Public Class TxData3Test
 
     Public Sub New()
         MyBase.New("TXDATA3")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         AddPowerParamsPktTx()
     End Sub
 
@@ -551,7 +551,7 @@ Public Class TxData4Test
 
     Public Sub New()
         MyBase.New("TXDATA4")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, TestParameter.eDataType.Decimal))
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.Decimal))
         AddPowerParamsPktTx()
     End Sub
 
