@@ -95,12 +95,12 @@ Public MustInherit Class BleRadioTestBasic
 
 
     Protected Overrides Function TestEndAndReport() As Integer
-        Dim lId As Integer = radiotestBle(TestEngine.TestEngineHandle, TestCommands.TEST_END, 0, 0, 0)
-        If lId = c_host_Clean_Exit Then
+        Dim lReturn As Integer = radiotestBle(TestEngine.TestEngineHandle, TestCommands.TEST_END, 0, 0, 0)
+        If lReturn = c_host_Clean_Exit Then
             If mLastGoodCommand = TestCommands.TEST_RX Then
                 Dim lRcvdPktCount As UInt16
-                lId = hqGetBleRxPktCount(TestEngine.TestEngineHandle, PKT_REPORT_TIMEOUT_MS, lRcvdPktCount)
-                If lId = Test.c_host_Clean_Exit Then
+                lReturn = hqGetBleRxPktCount(TestEngine.TestEngineHandle, PKT_REPORT_TIMEOUT_MS, lRcvdPktCount)
+                If lReturn = Test.c_host_Clean_Exit Then
                     mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("Received packet count: {0}", lRcvdPktCount))
                 End If
             End If
@@ -109,7 +109,7 @@ Public MustInherit Class BleRadioTestBasic
             mLastGoodCommand = TestCommands.TEST_END
         End If
 
-        Return lId
+        Return lReturn
     End Function
 
 End Class
@@ -125,12 +125,12 @@ Public Class BleRadioTxTestBasic
     End Sub
 
     Public Overrides Function PerformTest() As Integer
-        Dim lId As Integer = EndIfRequired()
-        If lId = c_host_Clean_Exit Then
-            lId = RunTestCommand(TestCommands.TEST_TX, CByte(Parameters(0).Value), CByte(Parameters(1).Value), CByte(Parameters(2).Value))
+        Dim lReturn As Integer = EndIfRequired()
+        If lReturn = c_host_Clean_Exit Then
+            lReturn = RunTestCommand(TestCommands.TEST_TX, CByte(Parameters(0).Value), CByte(Parameters(1).Value), CByte(Parameters(2).Value))
         End If
 
-        Return lId
+        Return lReturn
     End Function
 
 End Class
@@ -153,29 +153,29 @@ Public Class BleRadioRxTestBasic
     End Function
 
     Public Overrides Function PerformTest() As Integer
-        Dim lId As Integer = EndIfRequired()
+        Dim lReturn As Integer = EndIfRequired()
 
-        If lId = c_host_Clean_Exit Then
-            lId = RunTestCommand(TestCommands.TEST_RX, CByte(Parameters(0).Value), 0, 0)
+        If lReturn = c_host_Clean_Exit Then
+            lReturn = RunTestCommand(TestCommands.TEST_RX, CByte(Parameters(0).Value), 0, 0)
         End If
 
-        Return lId
+        Return lReturn
     End Function
 
     Public Overrides Function PerformContinuousTest() As Integer
-        Dim lId As Integer = 0
+        Dim lReturn As Integer = 0
         ' Only an RX started by these steps is cycled. Otherwise nothing is sent and 0 is
         ' returned.
         If mLastGoodCommand = TestCommands.TEST_RX Then
             ' Ending RX is what reports the packet count, so RX is restarted after each report.
             ' Each count covers one period.
-            lId = TestEndAndReport()
-            If lId = c_host_Clean_Exit Then
-                lId = RunTestCommand(TestCommands.TEST_RX, CByte(Parameters(0).Value), 0, 0)
+            lReturn = TestEndAndReport()
+            If lReturn = c_host_Clean_Exit Then
+                lReturn = RunTestCommand(TestCommands.TEST_RX, CByte(Parameters(0).Value), 0, 0)
             End If
         End If
 
-        Return lId
+        Return lReturn
     End Function
 
 End Class

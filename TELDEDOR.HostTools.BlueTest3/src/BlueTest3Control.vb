@@ -72,7 +72,7 @@ Partial Public Class BlueTest3Control
     ''' </summary>
     Public Shared Event ModeChange As EventHandler
 
-    Private Sub BlueTest3Control1_ConnectionSuccess(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ConnectionSuccess
+    Private Sub BlueTest3Control_ConnectionSuccess(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ConnectionSuccess
         ' Family 4 chips other than CYW4343x_A2 get a single "Reset" button, matching the
         ' teChipReset path in OnButtonUser1Click; the warm reset button is hidden for all
         ' family 4 chips.
@@ -318,12 +318,12 @@ Partial Public Class BlueTest3Control
     End Function
 
     Protected Overrides Function ConfigureDevice() As Boolean
-        Dim lChipFamily As Byte
+        Dim lRetVal As Byte
         Dim lSucceeded As Boolean
 
-        lChipFamily = Me.TestEngine.GetChipVersion()
+        lRetVal = Me.TestEngine.GetChipVersion()
         ' Configuration succeeds only when GetChipVersion returns 1.
-        lSucceeded = lChipFamily = 1
+        lSucceeded = lRetVal = 1
 
         Return lSucceeded
     End Function
@@ -457,7 +457,7 @@ Partial Public Class BlueTest3Control
                 AddTest(New ReadPioTest32)
             Else
                 AddTest(New SetPioTest16)
-                AddTest(New ReadPIOTest16)
+                AddTest(New ReadPioTest16)
             End If
         End If
 

@@ -104,9 +104,9 @@ Public Class LeDutTe
     ''' Other chips use radiotestBle in mode 1.
     ''' </summary>
     Public Overrides Function Lert(ByVal aChannel As Byte) As Boolean
-        Dim Literal As Boolean
+        Dim Result As Boolean
         If mTestEngine.ChipFamily = 4 AndAlso mTestEngine.ChipType >= XapHelper.ChipTypes.Jalapeno Then
-            Literal = Leert(aChannel, 1, 0)
+            Result = Leert(aChannel, 1, 0)
         Else
             Dim TeRes As Integer = CheckTeRes(TestEngine.radiotestBle(mConnHandle, 1, aChannel, 0, 0), "BLE TEST RX")
 
@@ -115,19 +115,19 @@ Public Class LeDutTe
                 ' started.
                 mTestModeActive = True
             End If
-            Literal = (TeRes = 1)
+            Result = (TeRes = 1)
         End If
 
-        Return Literal
+        Return Result
     End Function
 
     ''' <summary>
     ''' This splits by chip the same way as Lert. The fallback uses radiotestBle in mode 2.
     ''' </summary>
     Public Overrides Function Lett(ByVal aChannel As Byte, ByVal aLength As Byte, ByVal aPayloadType As Byte) As Boolean
-        Dim Literal As Boolean
+        Dim Result As Boolean
         If mTestEngine.ChipFamily = 4 AndAlso mTestEngine.ChipType >= XapHelper.ChipTypes.Jalapeno Then
-            Literal = Leett(aChannel, aLength, aPayloadType, 1)
+            Result = Leett(aChannel, aLength, aPayloadType, 1)
         Else
             Dim TeRes As Integer = CheckTeRes(TestEngine.radiotestBle(mConnHandle, 2, aChannel, aLength, aPayloadType), "BLE TEST TX")
 
@@ -135,10 +135,10 @@ Public Class LeDutTe
                 mTestModeActive = True
             End If
 
-            Literal = (TeRes = 1)
+            Result = (TeRes = 1)
         End If
 
-        Return Literal
+        Return Result
     End Function
 
     Public Overrides Function Leert(ByVal aChannel As Byte, ByVal aPhy As Byte, ByVal aModIndex As Byte) As Boolean

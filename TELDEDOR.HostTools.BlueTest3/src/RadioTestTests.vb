@@ -266,11 +266,11 @@ Public Class RadioStatusTest
         Dim lStatus(7) As UInt16
         ' This works in two stages: the first call asks the chip for status and the HQ read
         ' collects the reply. If the request fails, the read is skipped.
-        Dim lId As Integer = radiotestRadioStatus(TestEngine.TestEngineHandle)
-        If lId = Test.c_host_Clean_Exit Then
-            lId = hqGetRadioStatus(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
+        Dim lReturn As Integer = radiotestRadioStatus(TestEngine.TestEngineHandle)
+        If lReturn = Test.c_host_Clean_Exit Then
+            lReturn = hqGetRadioStatus(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
         End If
-        If lId = Test.c_host_Clean_Exit Then
+        If lReturn = Test.c_host_Clean_Exit Then
             mReporter.Report(IReporter.ReportWindows.RESULTS, "Radio Status Report:")
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal transmission level:       {0}", lStatus(0)))
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    External transmission level:       {0}", lStatus(1)))
@@ -280,7 +280,7 @@ Public Class RadioStatusTest
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    IQ trim:                      0x{0:X4}", lStatus(5)))
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Signal/image ratio for IQ trim:    {0}", lStatus(6)))
         End If
-        Return lId
+        Return lReturn
     End Function
 End Class
 
@@ -297,11 +297,11 @@ Public Class RadioStatusFullTest
         ' RadioStatusTest: here attenuation is index 6 and oscillator level is index 3, so labels
         ' cannot be copied between the two.
         Dim lStatus(10) As UInt16
-        Dim lId As Integer = radiotestRadioStatusArray(TestEngine.TestEngineHandle)
-        If lId = Test.c_host_Clean_Exit Then
-            lId = hqGetRadioStatusArray(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
+        Dim lReturn As Integer = radiotestRadioStatusArray(TestEngine.TestEngineHandle)
+        If lReturn = Test.c_host_Clean_Exit Then
+            lReturn = hqGetRadioStatusArray(TestEngine.TestEngineHandle, lStatus, HQ_TIMEOUT_MS)
         End If
-        If lId = Test.c_host_Clean_Exit Then
+        If lReturn = Test.c_host_Clean_Exit Then
             mReporter.Report(IReporter.ReportWindows.RESULTS, "Radio Status Full Report:")
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Internal transmission level:       {0}", lStatus(0)))
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    External transmission level:       {0}", lStatus(1)))
@@ -314,7 +314,7 @@ Public Class RadioStatusFullTest
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Frequency Error:              0x{0:X4}", lStatus(8)))
             mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("    Receive Frequency Error:           {0}", lStatus(9)))
         End If
-        Return lId
+        Return lReturn
     End Function
 End Class
 
@@ -374,13 +374,13 @@ Public MustInherit Class RxDataTest
     Public Overrides Function PerformContinuousTest() As Integer
         ' Waits up to 1000 ms for the statistics. mDataArrayUS must hold at least five values,
         ' since all five appear in the report.
-        Dim lId As Integer = hqGetRxdata(TestEngine.TestEngineHandle, 1000, mDataArrayUS)
-        If lId = c_host_Clean_Exit Then
+        Dim lReturn As Integer = hqGetRxdata(TestEngine.TestEngineHandle, 1000, mDataArrayUS)
+        If lReturn = c_host_Clean_Exit Then
             Dim lReport As String
             lReport = String.Format("RXPKTSTATS: NP: {0}, NGP: {1}, NCP: {2}, RSSI: {3},{4}.", mDataArrayUS(0), mDataArrayUS(1), mDataArrayUS(2), mDataArrayUS(3), mDataArrayUS(4))
             mReporter.Report(IReporter.ReportWindows.RESULTS, lReport)
         End If
-        Return lId
+        Return lReturn
     End Function
 End Class
 
@@ -474,14 +474,14 @@ Public Class RxStart2Test
 
     Public Overrides Function PerformContinuousTest() As Integer
 
-        Dim lId As Integer = hqGetRssi(TestEngine.TestEngineHandle, 1000, RSSI_SAMPLES, mDataArrayUS)
-        If lId = c_host_Clean_Exit Then
+        Dim lReturn As Integer = hqGetRssi(TestEngine.TestEngineHandle, 1000, RSSI_SAMPLES, mDataArrayUS)
+        If lReturn = c_host_Clean_Exit Then
             For lRssiIdx As UInt16 = 0 To RSSI_SAMPLES - 1
                 mReporter.Report(IReporter.ReportWindows.RESULTS, String.Format("RSSI: {0}.", mDataArrayUS(lRssiIdx)))
             Next
 
         End If
-        Return lId
+        Return lReturn
     End Function
 End Class
 

@@ -1,4 +1,4 @@
-Public Class ReadPIOTest16
+Public Class ReadPioTest16
     Inherits PioTest16
     Public Sub New()
         MyBase.New("Read PIO")

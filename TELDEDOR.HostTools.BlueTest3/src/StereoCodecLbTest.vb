@@ -14,7 +14,7 @@ Public Class StereoCodecLbTest : Inherits Test
 
     ''' <summary>
     ''' These are real rates in Hz, not indexes. The largest, 44100, still fits the CUShort
-    ''' conversion at 753.
+    ''' conversion in PerformTest.
     ''' </summary>
     Private ReadOnly SAMPLE_RATES() As Long = New Long() {8000, 11025, 16000, 22050, 24000, 32000, 44100}
     Private ReadOnly mSupported As Boolean

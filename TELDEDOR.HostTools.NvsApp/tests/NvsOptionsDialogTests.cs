@@ -11,22 +11,22 @@ using Timer = System.Windows.Forms.Timer;
 
 public class NvsOptionsDialogTests
 {
-    NvsOptionsDialog d;
+    NvsOptionsDialog dialog;
     int boxes;
 
-    T C<T>(string name) where T : Control => (T)d.Controls.Find(name, true)[0];
-    void Set(string name, int v) => C<NumericUpDown>(name).Value = v;
-    void Tick(string name) => C<CheckBox>(name).Checked = true;
-    void Click(string name) => C<Button>(name).PerformClick();
-    bool On(string name) => C<NumericUpDown>(name).Enabled;
+    T Find<T>(string name) where T : Control => (T)dialog.Controls.Find(name, true)[0];
+    void Set(string name, int v) => Find<NumericUpDown>(name).Value = v;
+    void Tick(string name) => Find<CheckBox>(name).Checked = true;
+    void Click(string name) => Find<Button>(name).PerformClick();
+    bool On(string name) => Find<NumericUpDown>(name).Enabled;
     string Props() => string.Join(" ", typeof(NvsOptionsDialog)
-        .GetProperties(BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly).Select(p => p.GetValue(d)));
+        .GetProperties(BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly).Select(p => p.GetValue(dialog)));
 
     // Runs body with a new dialog on one UI thread; fails instead of hanging.
     void Run(Action body)
     {
         Exception err = null;
-        var t = new Thread(() => { try { d = new NvsOptionsDialog(); body(); } catch (Exception e) { err = e; } }) { IsBackground = true };
+        var t = new Thread(() => { try { dialog = new NvsOptionsDialog(); body(); } catch (Exception e) { err = e; } }) { IsBackground = true };
         t.SetApartmentState(ApartmentState.STA);
         t.Start();
         Assert.True(t.Join(30000), "dialog hung");
@@ -41,15 +41,15 @@ public class NvsOptionsDialogTests
         using (var stepper = new Timer { Interval = 100 })
         using (var closer = new Timer { Interval = 50 })
         {
-            closer.Tick += (s, e) => { foreach (Form f in Application.OpenForms) if (f != d && f.Visible) { boxes++; f.Close(); break; } };
+            closer.Tick += (s, e) => { foreach (Form f in Application.OpenForms) if (f != dialog && f.Visible) { boxes++; f.Close(); break; } };
             stepper.Tick += (s, e) =>
             {
-                if (!d.Visible) return;
+                if (!dialog.Visible) return;
                 try { if (queue.Count == 0) throw new Exception("dialog still open after the last step"); queue.Dequeue()(); }
-                catch (Exception ex) { err = ex; queue.Clear(); d.Close(); }
+                catch (Exception ex) { err = ex; queue.Clear(); dialog.Close(); }
             };
             stepper.Start(); closer.Start();
-            var r = d.ShowDialog();
+            var r = dialog.ShowDialog();
             if (err != null) ExceptionDispatchInfo.Capture(err).Throw();
             Assert.True(queue.Count == 0, "dialog closed before its last step");
             return r;
@@ -104,10 +104,10 @@ public class NvsOptionsDialogTests
         Assert.Equal(accepted, Props());
         Show(() =>
         {
-            Assert.True(C<CheckBox>("checkBoxApplyFlashPio").Checked && On("numericPioMiso") && On("numericPioClock"));
-            Assert.False(C<CheckBox>("checkBoxApplyE2Pio").Checked || C<CheckBox>("checkBoxNoCheckBeforeBurn").Checked);
+            Assert.True(Find<CheckBox>("checkBoxApplyFlashPio").Checked && On("numericPioMiso") && On("numericPioClock"));
+            Assert.False(Find<CheckBox>("checkBoxApplyE2Pio").Checked || Find<CheckBox>("checkBoxNoCheckBeforeBurn").Checked);
             Assert.False(On("numericPioWp") || On("numericPioScl") || On("numericPioSda") || On("numericSubsystem") || On("numericChipSelect"));
-            Assert.Equal(new[] { 1m, 2m, 3m, 0m, 4m }, new[] { "numericPioMiso", "numericPioClock", "numericPioWp", "numericPioScl", "numericSubsystem" }.Select(n => C<NumericUpDown>(n).Value));
+            Assert.Equal(new[] { 1m, 2m, 3m, 0m, 4m }, new[] { "numericPioMiso", "numericPioClock", "numericPioWp", "numericPioScl", "numericSubsystem" }.Select(n => Find<NumericUpDown>(n).Value));
             Click("buttonCancel");
         });
     });
