@@ -25,7 +25,7 @@ Public MustInherit Class AudioTest : Inherits Test
         If aDevice = StreamDevice.CODEC OrElse aDevice = StreamDevice.DIGITAL_MIC Then
             If aChannel > MAX_CHANNEL_VALUE Then
                 Ret = 0
-                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel(s) must be <= {0} for {1}.", CUShort(MAX_CHANNEL_VALUE), aDevice.ToString))
+                mReporter.Report(IReporter.ReportWindows.LOG, String.Format("ERROR: Channel(s) must be <= {0} for {1}.", MAX_CHANNEL_VALUE, aDevice.ToString))
             End If
         ElseIf aDevice = StreamDevice.PCM Then
             If aChannel > 3 Then

@@ -67,7 +67,7 @@ Public Class ReadPioTestBanked
         lRetVal = Read()
         If Not lRetVal = 1 Then
             ' mErrLines prints as eight hex digits, for example 16 as 0x00000010.
-            SetReport(Name + " {0}" + ": Lines could not be read " + String.Format(HEX_FORMAT_32, CType(mErrLines, Object)))
+            SetReport(Name + " {0}" + ": Lines could not be read " + String.Format(HEX_FORMAT_32, mErrLines))
         End If
         Return lRetVal
     End Function
@@ -94,7 +94,7 @@ Public Class SetPioTestBanked
             lRetVal = Read()
         End If
         If Not lRetVal = 1 Then
-            SetReport(Name + " {0}" + ": Lines could not be set " + String.Format(HEX_FORMAT_32, CType(mErrLines, Object)))
+            SetReport(Name + " {0}" + ": Lines could not be set " + String.Format(HEX_FORMAT_32, mErrLines))
         End If
         Return lRetVal
     End Function

@@ -5,7 +5,7 @@ Public Class PcmExtLbIfTest : Inherits PcmLbBase
     Public Sub New()
         MyBase.New("PCM EXT LB")
         ' Added after the base parameter, so it becomes Parameters(1).
-        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.Enumeration))
     End Sub
 
     Public Overrides Function PerformTest() As Integer

@@ -4,7 +4,7 @@ Public Class PcmLbCallavioTest : Inherits Test
 
     Public Sub New()
         MyBase.New("PCM LB")
-        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.Enumeration))
     End Sub
 
     Public Overrides Function PerformTest() As Integer

@@ -6,7 +6,7 @@ Public Class PcmTimingInIfTest : Inherits Test
         MyBase.New("PCM TIMING IN")
         MyBase.Parameters.Add(New TestParameter("Clock PIO", 0, TestParameter.eDataType.Decimal16))
         MyBase.Parameters.Add(New TestParameter("Sync PIO", 1, TestParameter.eDataType.Decimal16))
-        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.Enumeration))
     End Sub
 
     Public Overrides Function PerformTest() As Integer

@@ -21,7 +21,7 @@ Public MustInherit Class PcmToneCallavioBase : Inherits Test
                                                 CLng(Frequency.FREQ_1000_HZ),
                                                 TestParameter.eDataType.Enumeration,
                                                 GetType(Frequency)))
-        MyBase.Parameters.Add(New TestParameter("Amplitude (0-8)", CInt(6), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Amplitude (0-8)", 6, TestParameter.eDataType.Enumeration))
     End Sub
 
 End Class

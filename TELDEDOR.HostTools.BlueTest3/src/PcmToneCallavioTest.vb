@@ -5,7 +5,7 @@ Public Class PcmToneCallavioTest : Inherits PcmToneCallavioBase
     Public Sub New()
         MyBase.New("PCM TONE")
         ' With no DC offset parameter in PcmToneCallavioBase, this lands at Parameters(2).
-        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.Enumeration))
     End Sub
 
     Public Overrides Function PerformTest() As Integer

@@ -5,7 +5,7 @@ Public Class PcmToneIfTest : Inherits PcmToneBase
     Public Sub New()
         MyBase.New("PCM TONE")
         ' Added after the three base parameters, so it becomes Parameters(3).
-        MyBase.Parameters.Add(New TestParameter("Interface", CInt(0), TestParameter.eDataType.Enumeration))
+        MyBase.Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.Enumeration))
     End Sub
 
     Public Overrides Function PerformTest() As Integer

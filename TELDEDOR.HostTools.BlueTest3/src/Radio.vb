@@ -341,11 +341,11 @@ Public Class CfgHoppingSeqTest
         MyBase.New("CFG HOPPING SEQ")
         ' One bit per channel across five words in fixed order. There are 79 channels, so the last
         ' word covers 15 bits and defaults to 0x7FFF.
-        Parameters.Add(New TestParameter("Channels 15-0", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
-        Parameters.Add(New TestParameter("Channels 31-16", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
-        Parameters.Add(New TestParameter("Channels 47-32", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
-        Parameters.Add(New TestParameter("Channels 63-48", CType(&HFFFF, System.Int64), TestParameter.eDataType.HEX))
-        Parameters.Add(New TestParameter("Channels 78-64", CType(&H7FFF, System.Int64), TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 15-0", &HFFFF, TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 31-16", &HFFFF, TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 47-32", &HFFFF, TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 63-48", &HFFFF, TestParameter.eDataType.HEX))
+        Parameters.Add(New TestParameter("Channels 78-64", &H7FFF, TestParameter.eDataType.HEX))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer

@@ -27,7 +27,6 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
 
         protected List<byte> mCommandBuffer;
         private SerialPort _mSerialPort;
-#pragma warning disable CA1416 // Validate platform compatibility
 
         /// <summary>
         /// Listed fastest first, per the baud rate limitation note above; Open casts the chosen
@@ -35,7 +34,6 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
         /// </summary>
         public readonly static uint[] mBaudRates =
             { 115200, 57600, 38400, 19200, 14400, 9600, 4800, 2400, 1200 };
-#pragma warning restore CA1416 // Validate platform compatibility
 
         private readonly ILeDut mDut;
         private TestStatus mTestStatus;
@@ -151,16 +149,12 @@ namespace TELDEDOR.HostTools.Common.TesterInterface
         {
             mCommandBuffer = new List<byte>();
             mSerialPort = new SerialPort();
-            // The DUT and delegate fields are cleared first and assigned from the arguments
-            // afterwards, so after construction they hold the arguments.
-            mDut = null;
             mTestStatus = TestStatus.IDLE;
             mCommsError = false;
             mInitiated = false;
             mDataReceivedAutoResetEvent = new AutoResetEvent(false);
             mWorkerCompleteAutoResetEvent = new AutoResetEvent(false);
             mBackgroundWorker = null;
-            mTifEventDelegate = null;
 
             mReportDelegate = aReportDelegate;
             mTifEventDelegate = aTifEventDelegate;
