@@ -225,12 +225,12 @@ Public Class Ber1Test
     ''' </summary>
     Public Overrides Function PerformTest() As Integer
         Dim retVal As Integer
-        Dim sTx As UInt16 = Parameters(0).Value
+        Dim sFreq As UInt16 = Parameters(0).Value
         Dim lHiDds As Byte = Parameters(1).Value
         Dim lRxAtn As UInt16 = Parameters(2).Value
         Dim lSampleSz As UInteger = Parameters(3).Value
 
-        retVal = TestEngine.radiotestBer1(TestEngine.TestEngineHandle, sTx, lHiDds, lRxAtn, lSampleSz)
+        retVal = TestEngine.radiotestBer1(TestEngine.TestEngineHandle, sFreq, lHiDds, lRxAtn, lSampleSz)
         Return retVal
     End Function
 End Class
